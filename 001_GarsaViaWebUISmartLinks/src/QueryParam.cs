@@ -1,0 +1,96 @@
+namespace GarsaVia.Web.UI.SmartLinks
+{
+	using System;
+	using System.Text;
+	using System.Xml.Serialization;
+	using System.Web;
+	using System.Web.UI;
+
+	/// <summary>
+	/// Query parameter as name and value in a Pair, with an optional attribute.
+	/// </summary>
+	public class QueryParam : Pair
+	{
+		#region Constructors
+
+		public QueryParam(QueryParam param) : base(param.Name, param.Value)
+		{
+			this.Attribute = param.Attribute;
+		}
+
+		public QueryParam(string name, string value) : base(name, value)
+		{
+		}
+
+		public QueryParam(string name, string value, string attribute) : base(name, value)
+		{
+			this.Attribute = attribute;
+		}
+
+		#endregion
+
+		#region Name and Value
+
+		public string Name 
+		{
+			get
+			{
+				return (string)(base.First);
+			}
+
+			set
+			{
+				base.First = value;
+			}
+		}
+
+		public string Value
+		{
+			get
+			{
+				return (string)(base.Second);
+			}
+
+			set
+			{
+				base.Second = value;
+			}
+		}
+
+		#endregion
+
+		#region Attributes
+
+		public string Attribute = null;
+
+		#endregion
+
+		#region ToString
+
+		public override string ToString()
+		{
+			StringBuilder sb = new StringBuilder(HttpUtility.UrlEncode(Name));
+
+			// An empty value with no attribute gives just the name; a null value still writes "=".
+			// The attribute follows "+" only after a non-empty value, so "a", "b", "c" gives
+			// "a=b+c".
+			if (this.Value != string.Empty || this.Attribute != null)
+			{
+				sb.Append('=');
+				sb.Append(HttpUtility.UrlEncode(this.Value));
+
+				if (this.Attribute != null)
+				{
+					if (this.Value != null && this.Value != string.Empty)
+						sb.Append('+');
+
+					sb.Append(HttpUtility.UrlEncode(this.Attribute));
+				}
+			}
+
+			return sb.ToString();
+		}
+
+		#endregion
+	}
+}

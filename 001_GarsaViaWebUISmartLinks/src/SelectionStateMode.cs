@@ -1,0 +1,30 @@
+namespace GarsaVia.Web.UI.SmartLinks
+{
+	using System;
+
+	/// <summary>
+	/// Enumerates selection state modes.
+	/// </summary>
+	public enum SelectionStateMode
+	{
+		/// <summary>
+		/// Single.
+		/// </summary>
+		Single,
+
+		/// <summary>
+		/// Path.
+		/// </summary>
+		Path,
+
+		/// <summary>
+		/// TopLevel.
+		/// </summary>
+		TopLevel,
+
+		/// <summary>
+		/// None.
+		/// </summary>
+		None,
+	}
+}
