@@ -1,0 +1,13 @@
+#!/usr/bin/env bash
+# Builds every part: the Win32 stand-in (gcc) and every project (dotnet SDK, net48).
+set -euo pipefail
+cd "$(dirname "$0")"
+mkdir -p stubs/Win32/lib
+for c in stubs/Win32/*.c; do
+  [ -f "$c" ] && gcc -shared -fPIC -O2 -o "stubs/Win32/lib/lib$(basename "$c" .c).so" "$c"
+done
+for p in 001_*/src/*.csproj 002_*/src/*.csproj stubs/*/*.vbproj 004_*/src/*.vbproj 003_*/src/*.vbproj 005_*/src/*.vbproj tests/*/*.csproj tests/*/*.vbproj; do
+  [ -f "$p" ] || continue
+  echo "== build $p"
+  dotnet build "$p" -nologo -clp:ErrorsOnly -v q
+done
