@@ -7,7 +7,61 @@ cd "$(dirname "$0")"
 export MONO_IOMAP=all LD_LIBRARY_PATH="$PWD/stubs/Win32/lib${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
 case "${1:-}" in
   data)
+    d=004_StaffTrackerWEB/src/Data
+    for db in StaffTrackerSystem StaffTracker; do
+      if [ ! -f "$d/$db.mdb" ]; then
+        rm -f "$d/$db.mdb.new"
+        sqlite3 "$d/$db.mdb.new" <"$d/$db.sql" >/dev/null
+        mv "$d/$db.mdb.new" "$d/$db.mdb"
+      fi
+    done
+    if [ ! -f "$d/Staff Tracker.ini" ]; then
+      # The INI names its folders by full path: those of this checkout.
+      ini=$(<"$d/Staff Tracker.ini.template"); web="$PWD/004_StaffTrackerWEB/src/"
+      printf '%s\n' "${ini//@WEB_DIR@/"$web"}" >"$d/Staff Tracker.ini"
+    fi
     ;;
+  server)
+    bash start.sh data
+    mkdir -p .run
+    if [ -z "${DISPLAY:-}" ]; then
+      # No screen here: a virtual one (Xvfb), which ends when the program ends.
+      rm -f .run/server.display
+      Xvfb -displayfd 3 -nolisten tcp 3>.run/server.display >/dev/null 2>&1 & xvfb=$!
+      while [ ! -s .run/server.display ]; do kill -0 $xvfb; sleep 0.2; done
+      export DISPLAY=":$(cat .run/server.display)"
+    fi
+    rm -f .run/server.pid
+    ( mono 004_StaffTrackerWEB/src/bin/StaffTrackerSERVER.exe & echo $! >.run/server.pid; wait $!
+      [ -z "${xvfb:-}" ] || kill $xvfb ) >.run/server.log 2>&1 &
+    while [ ! -s .run/server.pid ]; do sleep 0.2; done
+    echo "Staff Tracker Server is running on DISPLAY $DISPLAY (process $(cat .run/server.pid)); it stops from its Quit button, or: kill $(cat .run/server.pid)";;
+  example)
+    # The example site takes the library from its build (bash build.sh) into its bin/.
+    mkdir -p 001_GarsaViaWebUISmartLinks/example/bin
+    cp 001_GarsaViaWebUISmartLinks/src/bin/Debug/GarsaVia.Web.UI.SmartLinks.dll 001_GarsaViaWebUISmartLinks/example/bin/
+    bash serve.sh start 001_GarsaViaWebUISmartLinks/example 8081
+    echo "SmartLinks example: http://127.0.0.1:8081/Default.aspx";;
+  stop-example)
+    bash serve.sh stop 8081;;
+  web)
+    bash start.sh data
+    bash serve.sh start 004_StaffTrackerWEB/src 8082
+    echo "Staff Tracker.WEB: http://127.0.0.1:8082/wfrmLoadLogin.aspx";;
+  stop-web)
+    bash serve.sh stop 8082;;
+  gprs)
+    bash start.sh data
+    g=003_StaffTrackerGPRS/src
+    if [ ! -f "$g/Staff Tracker GPRS.ini" ]; then
+      # SystemPath names the web app's folder of this checkout, whose Data/ the phone app shares.
+      ini=$(<"$g/Staff Tracker GPRS.ini.template"); web="$PWD/004_StaffTrackerWEB/src/"
+      printf '%s\n' "${ini//@WEB_DIR@/"$web"}" >"$g/Staff Tracker GPRS.ini"
+    fi
+    bash serve.sh start "$g" 8083
+    echo "Staff Tracker GPRS: http://127.0.0.1:8083/mwfrmSplash.aspx";;
+  stop-gprs)
+    bash serve.sh stop 8083;;
   *)
     echo "usage: bash start.sh example|web|gprs|server|data|stop-<name>" >&2; exit 2;;
 esac

@@ -14,6 +14,11 @@ namespace GarsaVia.Web.UI.SmartLinks
 		Default,
 
 		/// <summary>
+		/// The same as Default: the content replaces the container's content.
+		/// </summary>
+		Asynchronous = Default,
+
+		/// <summary>
 		/// Use content nested.
 		/// </summary>
 		Visibility

@@ -448,7 +448,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 				// client reads it only when the argument is exactly 0 or 1, and child arguments
 				// are constructor results, so they are not confused with it.
 				bool epb = Node.EnablePostBack && !Node.Disabled && !Node.NonSelectable;
-				if (epb != node.Control.EnablePostBack)
+				if (epb != ((ISmartLink)node.Control).EnablePostBack)
 				{ 
 					if (isFirst)
 					{
@@ -595,7 +595,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 			{
 				object value = null;
 
-				IHierarchicalLinkCore surogate = (IHierarchicalLinkCore)Node.Owner.Control.Core;
+				IHierarchicalLinkCore surogate = (IHierarchicalLinkCore)((IControl)Node.Owner.Control).Core;
 
 				OnDataBind(dataBindings);
 
@@ -609,7 +609,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 						f = field.Substring(1);
 					}
 
-					if (Node.Eval(f, out value, Parent == null))
+					if (Node.Eval(f, ref value, Parent == null))
 					{
 						dataBindings[field] = surogate.TransformRelativeValue(f, value, Node.DataBoundUrlRoot);
 					}
@@ -645,7 +645,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 								if (field[0] == '@')
 								{
 									string f = field.Substring(1);
-									if (node.Eval(f, out value, Parent == null))
+									if (node.Eval(f, ref value, Parent == null))
 									{
 										dataBindings[field] = surogate.TransformRelativeValue(f, value, node.DataBoundUrlRoot);
 									}
@@ -683,7 +683,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 					if (field[0] == '@')
 					{
 						string f = field.Substring(1);
-						if (Node.Eval(f, out value, Parent == null))
+						if (Node.Eval(f, ref value, Parent == null))
 						{
 							dataBindings[field] = surogate.TransformRelativeValue(f, value, Node.DataBoundUrlRoot);
 						}

@@ -7,6 +7,11 @@ namespace GarsaVia.Web.UI.SmartLinks
 	{
 		Standard,
 
+		// Postback events: the names the controls use for the standard model.
+		Server = Standard,
+
+		ServerSide = Standard,
+
 		Alternative
 	}
 }

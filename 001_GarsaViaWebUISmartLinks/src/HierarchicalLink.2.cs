@@ -59,7 +59,8 @@ namespace GarsaVia.Web.UI.SmartLinks
 		{
 			get
 			{
-				return ownerNode;
+				// A node is its own children collection, and its constructor passes its parent here.
+				return (this as IHierarchicalLinkNode) ?? ownerNode;
 			}
 		}
 

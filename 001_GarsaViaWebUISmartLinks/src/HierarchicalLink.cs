@@ -5,7 +5,6 @@ namespace GarsaVia.Web.UI.SmartLinks
 	using System.Web.UI;
 	using System.ComponentModel;
 	using System.ComponentModel.Design;
-	using GarsaVia.Web.UI.WebControls;
 	using System.Collections.Specialized;
 
 	/// <summary>

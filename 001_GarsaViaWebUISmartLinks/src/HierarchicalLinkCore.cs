@@ -13,7 +13,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 	/// Represents the core link functionality of a SmartLink with
 	/// hierarchical nodes.
 	/// </summary>
-	public abstract class HierarchicalLinkCore : SmartLinkCore, IHierarchicalLinkCore
+	public abstract class HierarchicalLinkCore : SmartLinkCore, IHierarchicalLinkCore, IHierarchicalLinkNode
 	{
 		#region Properties
 

@@ -7,7 +7,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 	/// Full contract for a smart link server control. It covers templating, style sheets, cookies,
 	/// content linking, security events and client-side events.
 	/// </summary>
-	public interface ISmartLinkControl: ISmartLink, IClientSideEvents
+	public interface ISmartLinkControl: ISmartLink, IClientSideEvents, IClientSideObject
 	{
 		/// <summary>
 		/// URL of the template control that is loaded to render this link.

@@ -23,7 +23,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 		DefaultEvent("ServerClick"),
 		TemplateType(typeof(IMenuLink))
 	]
-	public class MenuLink : DHTMLHierarchicalLink, IMenuLink
+	public class MenuLink : DHTMLHierarchicalLink, IMenuLink, IMenuLinkTemplateSet, IMenuLinkUtils
 	{
 		[DefaultValue(false), Category("Behavior"), Browsable(false)]
 		public override bool EnableRootNode

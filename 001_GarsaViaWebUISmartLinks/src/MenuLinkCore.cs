@@ -5,8 +5,6 @@ using System.Collections;
 using System.Reflection;
 using System.ComponentModel;
 using System.Security.Cryptography;
-using GarsaVia.Web.UI.SmartLinks.CodeGen;
-using GarsaVia.Web.UI.SmartLinks.Layout;
 
 namespace GarsaVia.Web.UI.SmartLinks
 {

@@ -27,9 +27,9 @@ namespace GarsaVia.Web.UI.SmartLinks {
 		/// Starts as zero width and zero height, meaning no size adjustment.
 		/// </summary>
 		private System.Drawing.Size popupSizeOffset = Size.Empty;
-		private GetSizeDelegate popupOffset;
-		private GetSizeDelegate childPopupOffset;
-		private GetSizeDelegate sizeOffset;
+		private GetSizeDelegate popupOffset = new GetSizeDelegate(GetEmptySize);
+		private GetSizeDelegate childPopupOffset = new GetSizeDelegate(GetEmptySize);
+		private GetSizeDelegate sizeOffset = new GetSizeDelegate(DefaultCalcSizeOffset);
 
 		/// <summary>
 		/// Holds one MenuLinkTemplateDesc per kind, type and state that has a template set. Four
@@ -97,14 +97,14 @@ namespace GarsaVia.Web.UI.SmartLinks {
 			return Size.Empty;
 		}
 		/// <summary>
-		/// Starts as null until a callback is assigned.
+		/// Starts as GetEmptySize until a callback is assigned.
 		/// </summary>
 		public GetSizeDelegate PopupOffset {
 			get { return popupOffset; }
 			set { popupOffset = value; }
 		}
 		/// <summary>
-		/// Starts as null until a callback is assigned. It is kept apart from PopupOffset, so
+		/// Starts as GetEmptySize until a callback is assigned. It is kept apart from PopupOffset, so
 		/// nested popups can be placed differently from popups opened by top-level nodes.
 		/// </summary>
 		public GetSizeDelegate ChildPopupOffset {
@@ -113,15 +113,13 @@ namespace GarsaVia.Web.UI.SmartLinks {
 		}
 		/// <summary>
 		/// Ignores both arguments and always returns a zero offset. Its signature fits
-		/// GetSizeDelegate, so it can be assigned to CalcSizeOffset. CalcSizeOffset does not start
-		/// out set to it; it starts out null.
+		/// GetSizeDelegate; CalcSizeOffset starts out set to it.
 		/// </summary>
 		public static Size DefaultCalcSizeOffset ( MenuLink.NodeType type , MenuLink.NodeKind kind ) {
 			return Size.Empty;
 		}
 		/// <summary>
-		/// Starts as null until a callback is assigned, so callers must check for null before
-		/// invoking it.
+		/// Starts as DefaultCalcSizeOffset until a callback is assigned.
 		/// </summary>
 		public GetSizeDelegate CalcSizeOffset {
 			get { return sizeOffset; }

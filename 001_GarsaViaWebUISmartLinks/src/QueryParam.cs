@@ -7,22 +7,26 @@ namespace GarsaVia.Web.UI.SmartLinks
 	using System.Web.UI;
 
 	/// <summary>
-	/// Query parameter as name and value in a Pair, with an optional attribute.
+	/// Query parameter as name and value, with an optional attribute.
 	/// </summary>
-	public class QueryParam : Pair
+	public class QueryParam
 	{
+		private object First, Second;
+
 		#region Constructors
 
-		public QueryParam(QueryParam param) : base(param.Name, param.Value)
+		public QueryParam(QueryParam param) : this(param.Name, param.Value)
 		{
 			this.Attribute = param.Attribute;
 		}
 
-		public QueryParam(string name, string value) : base(name, value)
+		public QueryParam(string name, string value)
 		{
+			First = name;
+			Second = value;
 		}
 
-		public QueryParam(string name, string value, string attribute) : base(name, value)
+		public QueryParam(string name, string value, string attribute) : this(name, value)
 		{
 			this.Attribute = attribute;
 		}
@@ -35,12 +39,12 @@ namespace GarsaVia.Web.UI.SmartLinks
 		{
 			get
 			{
-				return (string)(base.First);
+				return (string)(First);
 			}
 
 			set
 			{
-				base.First = value;
+				First = value;
 			}
 		}
 
@@ -48,12 +52,12 @@ namespace GarsaVia.Web.UI.SmartLinks
 		{
 			get
 			{
-				return (string)(base.Second);
+				return (string)(Second);
 			}
 
 			set
 			{
-				base.Second = value;
+				Second = value;
 			}
 		}
 

@@ -13,6 +13,11 @@ namespace GarsaVia.Web.UI.SmartLinks
 		Single,
 
 		/// <summary>
+		/// The same as Single: the selected node only.
+		/// </summary>
+		Node = Single,
+
+		/// <summary>
 		/// Path.
 		/// </summary>
 		Path,

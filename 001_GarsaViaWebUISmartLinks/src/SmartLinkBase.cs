@@ -16,7 +16,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 	TemplateType(typeof(ISmartLink)),
 	TemplateType(typeof(ISmartLinkTemplate))
 	]
-	public abstract partial class SmartLinkBase : WebControl, ISmartLinkControl, ISmartLink, IClientSideExtensions, IPostBackDataHandler, IPostBackEventHandler
+	public abstract partial class SmartLinkBase : WebControl, ISmartLinkControl, ISmartLink, IControl, IClientSideExtensions, IPostBackDataHandler, IPostBackEventHandler
 	{
 		#region Constructors
 		/// <summary>

@@ -386,7 +386,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 		{
 			IControl icontrol = ctrl as IControl;
 			if (icontrol != null)
-				icontrol.Core.OnContainerLoad(e);
+				((ICore)icontrol.Core).OnContainerLoad(e);
 			else
 			{
 				foreach (Control childCtrl in ctrl.Controls)

@@ -10,7 +10,7 @@ using System.IO;
 namespace GarsaVia.Web.UI.SmartLinks
 {
     /// <exclude/>
-    public abstract class SmartLinkCore : CoreBase, ISmartLinkCore 
+    public abstract class SmartLinkCore : CoreBase, ISmartLinkCore, ISmartLinkContext 
     {
         public void CheckFile(string name)
         {

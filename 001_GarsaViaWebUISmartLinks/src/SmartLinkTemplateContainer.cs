@@ -2,7 +2,6 @@ using System;
 using System.ComponentModel;
 using System.Reflection;
 using System.Web.UI;
-using GarsaVia.Web.UI.WebControls;
 
 namespace GarsaVia.Web.UI.SmartLinks
 {

@@ -11,6 +11,11 @@ namespace GarsaVia.Web.UI.SmartLinks
 		Active,
 
 		/// <summary>
+		/// The same as Active: nodes get their link.
+		/// </summary>
+		Link = Active,
+
+		/// <summary>
 		/// Passive.
 		/// </summary>
 		Passive,

@@ -125,7 +125,7 @@ Public Class wfrmExit
                 Else
                     ' In normal exit mode, the default exit status is preselected and applied as
                     ' if its option had been clicked. "Out" also guesses a due-back slot.
-                    Select Case Session("gbolStaffTracker_DefaultExitStatus")
+                    Select Case Session("exit_gbolStaffTracker_DefaultExitStatus")
                         Case "Out"
                             optButton1.Checked = True
                             txtDueBack.SelectedIndex = intGuessDueBack()
@@ -512,7 +512,7 @@ Public Class wfrmExit
             lblWarn.Visible = True
             btnUpdate.Enabled = False
         Else
-            lblWarn.Visible = True
+            lblWarn.Visible = False
             btnUpdate.Enabled = True
         End If
     End Sub

@@ -243,7 +243,7 @@ Public Class wfrmMainMenu
 			ViewState("sortLocation") = "a"
 			ViewState("sortDue Back") = "a"
 			ViewState("sortComments") = "a"
-			ViewState("sortLastChangeBy") = "a"
+			ViewState("sortLast Change By") = "a"
 
 			Call msGetFullUserName()
 			Call msCheckLocationRecord()
@@ -331,7 +331,7 @@ Public Class wfrmMainMenu
 					ViewState("currentsort") = "Phone"
 					ViewState("sortOrder") = "strPhoneExt ASC"
 				Case "4"
-					ViewState("currentsort") = "Department"
+					ViewState("currentsort") = "Location"
 					ViewState("sortOrder") = "strPhone ASC"
 				Case "5"
 					ViewState("currentsort") = "Due Back"
@@ -340,7 +340,7 @@ Public Class wfrmMainMenu
 					ViewState("currentsort") = "Comments"
 					ViewState("sortOrder") = "strComments ASC"
 				Case "7"
-					ViewState("currentsort") = "strLastChangeBy"
+					ViewState("currentsort") = "Last Change By"
 					ViewState("sortOrder") = "strLastChangeBy ASC"
 				Case Else
 					ViewState("currentsort") = "Name"

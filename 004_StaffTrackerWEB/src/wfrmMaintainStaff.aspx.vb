@@ -38,6 +38,7 @@ Public Class wfrmMaintainStaff
     Protected WithEvents chkPasswordForWeb As System.Web.UI.WebControls.CheckBox
     Protected WithEvents lblPassword As System.Web.UI.WebControls.Label
     Protected WithEvents lblWarn As System.Web.UI.WebControls.Label
+    Protected WithEvents btnClearPassword As System.Web.UI.WebControls.ImageButton
 
 
 #End Region
@@ -372,7 +373,7 @@ Public Class wfrmMaintainStaff
         btnUpdate.Visible = True
     End Sub
 
-    Private Sub btnClearPassword_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs)
+    Private Sub btnClearPassword_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnClearPassword.Click
         txtPassword.Text = ""
         lblPassword.Text = ""
     End Sub

@@ -281,9 +281,9 @@ RestoreOldValues:
 			' calls must stay in the same order as the columns in the SQL above.
 			cmd.Parameters.Add(New OleDb.OleDbParameter("@Cust_Name", Cust_Name))
 			cmd.Parameters.Add(New OleDb.OleDbParameter("@Cust_Add1", Cust_Add1))
-			cmd.Parameters.Add(New OleDb.OleDbParameter("@Cust_Add2", CStr(IIf(Len(Cust_Add2) = 0, vbNull, Cust_Add2))))
-			cmd.Parameters.Add(New OleDb.OleDbParameter("@Cust_Phone", CStr(IIf(Len(Cust_Phone) = 0, vbNull, Cust_Phone))))
-			cmd.Parameters.Add(New OleDb.OleDbParameter("@Cust_Fax", CStr(IIf(Len(Cust_Fax) = 0, vbNull, Cust_Fax))))
+			cmd.Parameters.Add(New OleDb.OleDbParameter("@Cust_Add2", IIf(Len(Cust_Add2) = 0, DBNull.Value, Cust_Add2)))
+			cmd.Parameters.Add(New OleDb.OleDbParameter("@Cust_Phone", IIf(Len(Cust_Phone) = 0, DBNull.Value, Cust_Phone)))
+			cmd.Parameters.Add(New OleDb.OleDbParameter("@Cust_Fax", IIf(Len(Cust_Fax) = 0, DBNull.Value, Cust_Fax)))
 			cmd.Parameters.Add(New OleDb.OleDbParameter("@RegoNo", Trim(txtRegoNo.Text)))
 			cmd.Parameters.Add(New OleDb.OleDbParameter("@intNumUser", Val(txtNumUser.Text)))
 			cmd.Parameters.Add(New OleDb.OleDbParameter("@Cust_Autho0", UCase(Cust_AuthoNo(0))))

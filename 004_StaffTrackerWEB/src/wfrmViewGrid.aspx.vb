@@ -91,7 +91,7 @@ Public Class wfrmViewGrid
             ViewState("sortLocation") = "a"
             ViewState("sortDue Back") = "a"
             ViewState("sortComments") = "a"
-            ViewState("sortLastChangeBy") = "a"
+            ViewState("sortLast Change By") = "a"
             ViewState("username") = Session("username")
         ElseIf ViewState("username") = "" Then
             Response.Write("<script language=""javascript"">" & vbNewLine & _
@@ -154,7 +154,7 @@ Public Class wfrmViewGrid
                     ViewState("sortOrder") = "strPhoneExt ASC"
 
                 Case "4"
-                    ViewState("currentsort") = "Department"
+                    ViewState("currentsort") = "Location"
                     ViewState("sortOrder") = "strPhone ASC"
 
                 Case "5"
@@ -165,7 +165,7 @@ Public Class wfrmViewGrid
                     ViewState("currentsort") = "Comments"
                     ViewState("sortOrder") = "strComments ASC"
                 Case "7"
-                    ViewState("currentsort") = "strLastChangeBy"
+                    ViewState("currentsort") = "Last Change By"
                     ViewState("sortOrder") = "strLastChangeBy ASC"
                 Case Else ' Default
                     ViewState("currentsort") = "Name"

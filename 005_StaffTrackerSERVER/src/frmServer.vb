@@ -158,6 +158,7 @@ LOAD_ERR:
         Else
             'Clear un-used statuses
             '------------------------
+30:         StaffMst.Requery() 'Staff added since the last pass must be found too
 40:         rstData = dbsDatabase.OpenRecordset("SELECT strName, strF2 from tblLocation", DAO.RecordsetTypeEnum.dbOpenDynaset)
 50:         If rstData.RecordCount <> 0 Then
 60:             rstData.MoveFirst()

@@ -72,4 +72,19 @@ Module modErrorHandler
         End Select
         MsgBox(strText, intMsgType, strHeader)
     End Sub
+
+    Public Function gfErrorRoutine(ByVal intError As Integer) As Integer
+        'Tells an error handler how to go on after the error intError:
+        '0 retries the failing statement, 1 skips it, 3 reports it through gUnexpectedError
+        Select Case intError
+            Case 3186, 3187, 3188, 3197, 3218, 3260
+                'Record locking errors clear once the other user is done, so the statement is tried again
+                gfErrorRoutine = 0
+            Case 3021, 3167
+                'No current record or a deleted one: a walk through the rows goes on with the next
+                gfErrorRoutine = 1
+            Case Else
+                gfErrorRoutine = 3
+        End Select
+    End Function
 End Module

@@ -1,0 +1,1 @@
+<%@ Application Inherits="StaffTracker.WEB.Global" %>

@@ -1,0 +1,92 @@
+Imports System.IO
+Imports StaffTracker.WEB
+Imports Xunit
+
+' modMain's INI access (through the Win32 stand-in), its encryption of the INI's impersonation
+' details, and the licence code check, as StaffTracker.WEB.dll holds them.
+Public Class IniCryptoTests
+
+    ' An INI file path as modMain builds it: a folder, then "Data\Staff Tracker.ini"
+    Private Function NewIniPath() As String
+        Dim strDir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(Path.Combine(strDir, "Data"))
+        Return strDir & "/Data\Staff Tracker.ini"
+    End Function
+
+    <Fact>
+    Public Sub IniWrite_ThenRead_GivesTheValueInAnyLetterCase()
+        Dim strValue As String = Nothing
+        modMain.giniPath = NewIniPath()
+
+        Assert.True(modMain.gIniWrite("Options", "SystemName", "Head Office"))
+
+        Assert.True(modMain.gIniRead("OPTIONS", "systemname", strValue))
+        Assert.Equal("Head Office", strValue)
+    End Sub
+
+    <Fact>
+    Public Sub IniRead_MissingOrEmptyKey_IsFalse()
+        Dim strValue As String = "old"
+        modMain.giniPath = NewIniPath()
+        File.WriteAllText(modMain.giniPath.Replace("\", "/"), "[System]" & vbCrLf & "ExitURL=" & vbCrLf)
+
+        Assert.False(modMain.gIniRead("System", "ContDBPath", strValue))
+        Assert.Null(strValue)
+        Assert.False(modMain.gIniRead("System", "ExitURL", strValue))
+    End Sub
+
+    <Fact>
+    Public Sub IniWrite_ReplacesTheKeyOfItsOwnSectionOnly()
+        Dim strValue As String = Nothing
+        modMain.giniPath = NewIniPath()
+        File.WriteAllText(modMain.giniPath.Replace("\", "/"), _
+            "[Options]" & vbCrLf & "SystemName = one" & vbCrLf & vbCrLf & "[System]" & vbCrLf & "SystemName=two" & vbCrLf)
+
+        modMain.gIniWrite("options", "SYSTEMNAME", "three")
+        modMain.gIniWrite("System", "LastUser", "jbloggs")
+
+        modMain.gIniRead("Options", "SystemName", strValue)
+        Assert.Equal("three", strValue)
+        modMain.gIniRead("System", "SystemName", strValue)
+        Assert.Equal("two", strValue)
+        modMain.gIniRead("System", "LastUser", strValue)
+        Assert.Equal("jbloggs", strValue)
+    End Sub
+
+    <Fact>
+    Public Sub EncryptString_DecryptsBackToTheText()
+        Dim strEncrypted As String = modMain.mfEncryptString("OFFICE\jbloggs", 130)
+
+        Assert.Equal(320, Len(strEncrypted))
+        Assert.Equal("OFFICE\jbloggs", modMain.mfExtractEncText(modMain.mfDecryptString(strEncrypted, 130)))
+    End Sub
+
+    ' Published Blowfish test vector: key FEDCBA9876543210, plain text 0123456789ABCDEF
+    <Fact>
+    Public Sub StringEnc_FirstBlockMatchesPublishedVector()
+        modHelpers.blf_KeyInit(modHelpers.cv_BytesFromString(modHelpers.cv_StringFromHex("FEDCBA9876543210")))
+
+        Dim strEncrypted As String = modHelpers.blf_StringEnc(modHelpers.cv_StringFromHex("0123456789ABCDEF"))
+
+        Assert.Equal(16, Len(strEncrypted))
+        Assert.Equal("0ACEAB0FC6A0A28D", modHelpers.cv_HexFromString(Left(strEncrypted, 8)))
+    End Sub
+
+    <Fact>
+    Public Sub CheckAuthoCode_CodesNotIssuedForTheRecord_IsFalse()
+        modMain.Cust_Name = "Example Pty Ltd"
+        modMain.Cust_Add1 = "1 Main Street"
+        modMain.Cust_Add2 = "Adelaide SA 5000"
+        modMain.Cust_Phone = "08 8000 0000"
+        modMain.Cust_Fax = "08 8000 0001"
+        modMain.RegoNo = "WLOC-0001"
+        modMain.Cust_IsDemo = 0
+        modMain.Cust_NagDays = 30
+        modMain.Cust_AuthoNo(0) = "0123456789ABCDEF"
+        modMain.Cust_AuthoNo(1) = "0123456789ABCDEF"
+        modMain.Cust_AuthoNo(4) = "0123456789ABCDEF"
+
+        Assert.False(modMain.gfCheckAuthoCode(5))
+    End Sub
+
+End Class
