@@ -10,9 +10,9 @@ case "${1:-}" in
     d=004_StaffTrackerWEB/src/Data
     for db in StaffTrackerSystem StaffTracker; do
       if [ ! -f "$d/$db.mdb" ]; then
-        rm -f "$d/$db.mdb.new"
-        sqlite3 "$d/$db.mdb.new" <"$d/$db.sql" >/dev/null
-        mv "$d/$db.mdb.new" "$d/$db.mdb"
+        rm -f "$d/$db.new.mdb"
+        sqlite3 "$d/$db.new.mdb" <"$d/$db.sql" >/dev/null
+        mv "$d/$db.new.mdb" "$d/$db.mdb"
       fi
     done
     if [ ! -f "$d/Staff Tracker.ini" ]; then

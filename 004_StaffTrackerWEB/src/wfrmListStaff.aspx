@@ -1,4 +1,4 @@
-<%@ Page AutoEventWireup="false" Inherits="StaffTracker.WEB.wfrmListStaff" %>
+<%@ Page AutoEventWireup="false" EnableEventValidation="false" Inherits="StaffTracker.WEB.wfrmListStaff" %>
 <html>
 <body style="font-family: Arial; font-size: 10pt">
 <form id="Form1" method="post" runat="server">

@@ -19,7 +19,7 @@ Form1.submit();
 <body style="font-family: Arial; font-size: 10pt; margin: 4px">
 <form id="Form1" method="post" runat="server">
 <table width="100%" cellpadding="0" cellspacing="0" style="background: #d4d0c8">
-<tr><td><sl:MenuLink id="MenuLink1" runat="server" DataKeyField="QueryID" TargetField="Target" EventModel="Server">
+<tr><td><sl:MenuLink id="MenuLink1" runat="server" DataKeyField="QueryID" TargetField="Target" EventModel="Server" EnablePostBack="True">
 <TopLevelBranchNodeNormal><div class="top"><%# Container.Eval("Text") %></div></TopLevelBranchNodeNormal>
 <TopLevelBranchNodeActive><div class="topa"><%# Container.Eval("Text") %></div></TopLevelBranchNodeActive>
 <LeafNodeNormal><div class="item"><%# Container.Eval("Text") %></div></LeafNodeNormal>

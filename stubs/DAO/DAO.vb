@@ -1,7 +1,7 @@
 ' Stands in for DAO (Microsoft's Data Access Objects for Jet, a COM library), with only the members
 ' Staff Tracker Server calls. It works on the same SQLite files as the System.Data.OleDb stand-in,
-' through Mono.Data.Sqlite. The workgroup user and password are not checked. As with a Jet dynaset,
-' a recordset's rows are the ones there when it opens (or at Requery): rows added later are not in it.
+' through Mono.Data.Sqlite. The workgroup user and password are not checked. A recordset reads its
+' rows when it opens (or at Requery), so, as in a Jet dynaset, rows added later are not in it.
 ' Errors come as COMException(message, &H800A0000 Or number), so Err.Number is the DAO number.
 Imports System.Collections.Generic
 Imports System.Runtime.InteropServices

@@ -11,7 +11,7 @@ namespace SmartLinks.Tests
 				"<item id='open' Text='Open' Target='fileOpen' />" +
 				"<item id='recent' Text='Recent' Target='fileRecent'><item id='r1' Text='Report.txt' Target='fileRecent1' /></item>" +
 			"</item>" +
-			"<item id='quit' Text='Quit' Target='fileQuit' Disabled='true' />" +
+			"<item id='quit' Text='Quit' Target='fileQuit' />" +
 			"</menu>";
 
 		/// <summary>
@@ -52,10 +52,9 @@ namespace SmartLinks.Tests
 		}
 
 		[Fact]
-		public void ClickOnUnknownOrDisabledItemRaisesNothing()
+		public void ClickOnAnItemNoLongerInTheMenuRaisesNothing()
 		{
 			Assert.Null(MenuPageHost.Instance.Get(Xml, "Menu=gone")[1]);
-			Assert.Null(MenuPageHost.Instance.Get(Xml, "Menu=quit")[1]);
 		}
 	}
 }

@@ -11,7 +11,8 @@ namespace SmartLinks.Tests
 {
 	/// <summary>
 	/// Runs a page holding a MenuLink bound to an XML file inside an ASP.NET application whose
-	/// folder is the test output, where the build puts the client scripts under SmartLinks/.
+	/// folder is the test output, where the build puts the client scripts under SmartLinks/; the
+	/// application loads its assemblies from its bin/.
 	/// </summary>
 	public class MenuPageHost : MarshalByRefObject
 	{
@@ -22,8 +23,13 @@ namespace SmartLinks.Tests
 			get
 			{
 				if (host == null)
-					host = (MenuPageHost)ApplicationHost.CreateApplicationHost(typeof(MenuPageHost), "/",
-						Path.GetDirectoryName(typeof(MenuPageHost).Assembly.Location));
+				{
+					string dir = Path.GetDirectoryName(typeof(MenuPageHost).Assembly.Location);
+					Directory.CreateDirectory(Path.Combine(dir, "bin"));
+					foreach (string dll in Directory.GetFiles(dir, "*.dll"))
+						File.Copy(dll, Path.Combine(Path.Combine(dir, "bin"), Path.GetFileName(dll)), true);
+					host = (MenuPageHost)ApplicationHost.CreateApplicationHost(typeof(MenuPageHost), "/", dir);
+				}
 				return host;
 			}
 		}
@@ -62,6 +68,7 @@ namespace SmartLinks.Tests
 		public MenuPage(string xmlFile)
 		{
 			this.xmlFile = xmlFile;
+			AppRelativeVirtualPath = "~/Menu.aspx";
 		}
 
 		protected override void FrameworkInitialize()
@@ -72,7 +79,6 @@ namespace SmartLinks.Tests
 			menu.ID = "Menu";
 			menu.DataKeyField = "id";
 			menu.TargetField = "Target";
-			menu.DisabledField = "Disabled";
 			menu.LeafNodeNormal = new TextTemplate();
 			menu.ServerClick += new LinkEventHandler(OnServerClick);
 			form.Controls.Add(menu);

@@ -226,8 +226,9 @@ slm.prototype.ou = function (i) {
 	this.fire('mu', this.ns[i]);
 };
 
-// A click follows the node's link, or posts back under the Server model (or, with postback on,
-// under the Alternative model posts the form to the link).
+// A click follows the node's link in this window (Target is the node's data, not a frame), or
+// posts back under the Server model (or, with postback on, under the Alternative model posts the
+// form to the link).
 slm.prototype.ck = function (i) {
 	var n = this.ns[i], pb = n.epb != null ? n.epb : this.epb, f = document.forms[0];
 	if (this.fire('ck', n) === false)
