@@ -5,7 +5,7 @@ cd "$(dirname "$0")"
 bash build.sh || exit 1
 export MONO_IOMAP=all LD_LIBRARY_PATH="$PWD/stubs/Win32/lib${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
 if [ -z "${DISPLAY:-}" ]; then Xvfb :99 -nolisten tcp >/dev/null 2>&1 & XVFB=$!; export DISPLAY=:99; fi
-SITES="example gprs"
+SITES="example gprs web"
 trap 'for s in $SITES; do bash start.sh stop-$s >/dev/null 2>&1; done; [ -n "${XVFB:-}" ] && kill $XVFB' EXIT
 bash start.sh data
 for s in $SITES; do bash start.sh "$s" || exit 1; done

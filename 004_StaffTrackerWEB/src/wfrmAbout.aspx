@@ -4,7 +4,7 @@
 <form id="Form1" method="post" runat="server">
 <table width="520" cellpadding="4">
 <tr><td colspan="2"><asp:Label id="Label7" runat="server" Width="100%" Font-Bold="True" Font-Size="14pt">Staff Tracker.WEB</asp:Label></td></tr>
-<tr><td rowspan="4" valign="top"><asp:ImageButton id="image1" runat="server" ImageUrl="Images/logo.gif" AlternateText="Staff Tracker.WEB"></asp:ImageButton></td>
+<tr><td rowspan="4" valign="top"><asp:ImageButton id="image1" runat="server" ImageUrl="Images/Logo.bmp" AlternateText="Staff Tracker.WEB"></asp:ImageButton></td>
 <td><asp:Label id="Label1" runat="server">Version:</asp:Label> <asp:Label id="lblVersion" runat="server"></asp:Label></td></tr>
 <tr><td><asp:Label id="Label2" runat="server">Date:</asp:Label> <asp:Label id="lblDate" runat="server"></asp:Label></td></tr>
 <tr><td><asp:Label id="lblRego2" runat="server"></asp:Label></td></tr>

@@ -56,7 +56,7 @@ Public Class wfrmForceLogout
             OleDRead1 = OleDComm1.ExecuteReader()
             While OleDRead1.Read()
                 Dim newComm As OleDbCommand
-                newComm = New OleDbCommand("INSERT INTO tblMessage (dteWhen, strNameTo, strNameFrom, strMessage) VALUES (#" & Now & "#, ?, ?, '" & Chr(255) & "')", OleConn1)
+                newComm = New OleDbCommand("INSERT INTO tblMessage (dteWhen, strNameTo, strNameFrom, strMessage) VALUES (#" & Format(Now, "MM/dd/yyyy HH:mm:ss") & "#, ?, ?, '" & Chr(255) & "')", OleConn1)
                 newComm.Parameters.Add(New OleDbParameter("?", getDBFieldString(OleDRead1, 0).Trim))
                 newComm.Parameters.Add(New OleDbParameter("?", Convert.ToString(Session("userfullname"))))
                 newComm.ExecuteNonQuery()

@@ -3,7 +3,7 @@
 <body style="font-family: Arial; font-size: 10pt">
 <form id="Form1" method="post" enctype="multipart/form-data" runat="server">
 <table width="560" cellpadding="4">
-<tr><td><asp:Image id="Image1" runat="server" ImageUrl="Images/logo.gif" AlternateText="Staff Tracker.WEB"></asp:Image></td>
+<tr><td><asp:Image id="Image1" runat="server" ImageUrl="Images/Logo.bmp" AlternateText="Staff Tracker.WEB"></asp:Image></td>
 <td><asp:Label id="Label6" runat="server" Width="100%" Font-Bold="True" Font-Size="12pt">Link to an existing Staff Tracker installation</asp:Label></td></tr>
 <tr><td colspan="2"><asp:Label id="lblText2" runat="server" Width="100%"></asp:Label></td></tr>
 <tr><td><asp:Label id="Label4" runat="server">Current INI file:</asp:Label></td><td><asp:Label id="lblPath" runat="server"></asp:Label></td></tr>

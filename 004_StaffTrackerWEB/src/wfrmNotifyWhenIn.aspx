@@ -7,7 +7,7 @@
 <asp:Repeater id="DataGrid" runat="server">
 <HeaderTemplate><table width="100%" cellpadding="2"><tr><th align="left">Name</th><th align="left">Notify</th></tr></HeaderTemplate>
 <ItemTemplate><tr><td><%# Server.HtmlEncode(Eval("strFirstName") + " " + Eval("Surname")) %></td>
-<td><asp:Button runat="server" OnClick="msGridClick" Width="60px" CommandName='<%# Eval("Staff ID") %>' Text='<%# mfNotify(Eval("Staff ID").ToString()) %>'></asp:Button></td></tr></ItemTemplate>
+<td><asp:Button id="btnNotify" runat="server" OnClick="msGridClick" Width="60px" CommandName='<%# Eval("Staff ID") %>' Text='<%# mfNotify(Eval("Staff ID").ToString()) %>'></asp:Button></td></tr></ItemTemplate>
 <FooterTemplate></table></FooterTemplate>
 </asp:Repeater>
 </div>

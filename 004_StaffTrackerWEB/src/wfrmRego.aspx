@@ -3,7 +3,7 @@
 <body style="font-family: Arial; font-size: 10pt">
 <form id="Form1" method="post" runat="server">
 <table width="740" cellpadding="3">
-<tr><td rowspan="2"><asp:ImageButton id="ImageButton1" runat="server" ImageUrl="Images/logo.gif" AlternateText="Staff Tracker.WEB"></asp:ImageButton></td>
+<tr><td rowspan="2"><asp:ImageButton id="ImageButton1" runat="server" ImageUrl="Images/Logo.bmp" AlternateText="Staff Tracker.WEB"></asp:ImageButton></td>
 <td colspan="3"><asp:Label id="lblRego1" runat="server" Width="100%"></asp:Label></td></tr>
 <tr><td colspan="3"><asp:Label id="lblRego2" runat="server" Width="100%"></asp:Label></td></tr>
 <tr><td><asp:Label id="Label1" runat="server">Customer name</asp:Label></td><td colspan="3"><asp:TextBox id="Text1" runat="server" Width="400px" MaxLength="40"></asp:TextBox></td></tr>

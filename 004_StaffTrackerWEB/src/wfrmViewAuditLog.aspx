@@ -13,8 +13,8 @@
 <FooterTemplate></table></FooterTemplate>
 </asp:Repeater>
 <asp:Label id="lblWarn" runat="server" Width="100%" Font-Bold="True">There are no audit records.</asp:Label>
-<asp:Label id="lblWarn2" runat="server" Width="100%" Visible="False">Status changes are recorded while auditing is switched on</asp:Label>
-<asp:Label id="lblWarn3" runat="server" Width="100%" Visible="False">in the System Settings.</asp:Label>
+<asp:Label id="lblWarn2" runat="server" Width="100%" style="text-align: center" Visible="False">Status changes are recorded while auditing is switched on</asp:Label>
+<asp:Label id="lblWarn3" runat="server" Width="100%" style="text-align: center" Visible="False">in the System Settings.</asp:Label>
 </div>
 <asp:Label id="lblExport" runat="server" Width="740px" ForeColor="Blue"></asp:Label>
 <p align="center"><asp:Button id="btnExport" runat="server" Text="Export" ToolTip="Export the audit log to a text file in the Data folder" Width="80px"></asp:Button>

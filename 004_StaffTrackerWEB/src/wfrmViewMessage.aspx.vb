@@ -1,5 +1,4 @@
 Imports System.Data.OleDb
-Imports System.Web.UI.WebControls
 
 ''' <summary>
 ''' Lists the messages sent to the signed-in user and deletes them one at a time. The Chr(255) rows

@@ -108,7 +108,7 @@ Public Class wfrmSendMessage
             oCmd = New OleDb.OleDbCommand( _
                 "INSERT INTO tblMessage " & _
                         "(dteWhen, strNameTo, strNameFrom, strMessage, strReturnNo) " & _
-                "VALUES (#" & Now() & "#, ?, ?, ?, ?)" _
+                "VALUES (#" & Format(Now(), "MM/dd/yyyy HH:mm:ss") & "#, ?, ?, ?, ?)" _
                 , Me.OleDbConnection1)
             oCmd.Parameters.AddWithValue("@strNameTo", Convert.ToString(Me.cboUser.SelectedValue))
             oCmd.Parameters.AddWithValue("@strNameFrom", Convert.ToString(Session("userfullname")))

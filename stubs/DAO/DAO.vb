@@ -66,7 +66,7 @@ Namespace DAO
         Friend ReadOnly Connection As SqliteConnection
 
         Friend Sub New(ByVal strFile As String)
-            Connection = New SqliteConnection("Data Source=" & strFile)
+            Connection = New SqliteConnection("Data Source=" & strFile & ";Journal Mode=WAL")
             Connection.Open()
         End Sub
 

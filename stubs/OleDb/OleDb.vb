@@ -55,7 +55,7 @@ Namespace Global.System.Data.OleDb
                 Throw New OleDbException("Could not find file '" & strFile & "'.", Nothing)
             End If
             Try
-                mConnection = New SqliteConnection(New SqliteConnectionStringBuilder With {.DataSource = strFile}.ToString)
+                mConnection = New SqliteConnection(New SqliteConnectionStringBuilder With {.DataSource = strFile}.ToString & ";Journal Mode=WAL")
                 mConnection.Open()
             Catch ex As SqliteException
                 mConnection = Nothing

@@ -104,7 +104,7 @@ Public Class MwfrmSplashTests
 
     ' Runs SQL on a database of the web app's Data folder; gives the first row's values as text.
     Private Shared Function Query(ByVal db As String, ByVal sql As String, ParamArray values() As String) As String()
-        Using conn As New SqliteConnection("Data Source=" & IO.Path.Combine(DataDir, db)), comm As New SqliteCommand(sql, conn)
+        Using conn As New SqliteConnection("Data Source=" & IO.Path.Combine(DataDir, db) & ";Journal Mode=WAL"), comm As New SqliteCommand(sql, conn)
             For Each v As String In values
                 comm.Parameters.AddWithValue(Nothing, v)
             Next

@@ -48,7 +48,7 @@ Public Class ServerPassTests
 
     Private Shared Function Exec(ByVal strDb As String, ByVal strSql As String, ParamArray values() As Object) As List(Of String)
         Dim rows As New List(Of String)
-        Using cn As New SqliteConnection("Data Source=" & strDb), cmd As New SqliteCommand(strSql, cn)
+        Using cn As New SqliteConnection("Data Source=" & strDb & ";Journal Mode=WAL"), cmd As New SqliteCommand(strSql, cn)
             cn.Open()
             For i As Integer = 0 To values.Length - 1
                 cmd.Parameters.AddWithValue("@" & i, values(i))

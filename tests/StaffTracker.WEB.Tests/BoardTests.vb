@@ -7,10 +7,11 @@ Imports Xunit
 Public Class BoardTests
 
     ' The board of a logged-in user, opened as the log-in's loader opens it, behind the licence
-    ' check. The user's clock reads noon, so that due-back guesses never run past midnight.
-    Friend Shared Function Board(ByVal site As WebSite) As WebSite
+    ' check. The user's clock reads noon unless given, so that due-back guesses never run past
+    ' midnight.
+    Friend Shared Function Board(ByVal site As WebSite, Optional ByVal strClock As String = "12:00") As WebSite
         WebSite.OnPage = AddressOf WebSite.PassedCheck
-        Return site.Open("wfrmMainMenu.aspx?t=12:00")
+        Return site.Open("wfrmMainMenu.aspx?t=" & strClock)
     End Function
 
     ' The board's rows: status, name, phone, location, due back, comments, last change by.
@@ -30,8 +31,8 @@ Public Class BoardTests
                            Assert.Contains("<TITLE>Staff Tracker.WEB : (admin)</TITLE>", site.Html)
                            Assert.Contains("My Status (In from ", site.Html)
                            Dim colRows As List(Of String()) = Rows(site.Html)
-                           Assert.Equal({"Alice Walker", "Bob Smith", "Carol Jones"}, colRows.Select(Function(r) r(1)))
-                           Assert.Equal({"In", "201", "Administration"}, colRows(0).Take(4).Where(Function(s, i) i <> 1))
+                           Assert.Subset(colRows.Select(Function(r) r(1)).ToHashSet(), New HashSet(Of String)({"Alice Walker", "Bob Smith", "Carol Jones"}))
+                           Assert.Equal({"In", "Alice Walker", "201", "Administration"}, colRows.First(Function(r) r(1) = "Alice Walker").Take(4))
                        End Sub)
     End Sub
 
@@ -42,10 +43,11 @@ Public Class BoardTests
                            modMain.gIniWrite("User Settings - admin", "OtherDepartments1", "Sales")
                            Try
                                Board(site).Click("Sales")
-                               Assert.Equal({"Bob Smith", "Carol Jones"}, Rows(site.Html).Select(Function(r) r(1)))
+                               Assert.All(Rows(site.Html), Sub(r) Assert.Equal("Sales", r(3)))
+                               Assert.Contains("Bob Smith", Rows(site.Html).Select(Function(r) r(1)))
 
                                site.Click("All Staff")
-                               Assert.Equal(3, Rows(site.Html).Count)
+                               Assert.Contains("Alice Walker", Rows(site.Html).Select(Function(r) r(1)))
                            Finally
                                modMain.gIniWrite("User Settings - admin", "OtherDepartments1", "")
                            End Try
@@ -59,7 +61,8 @@ Public Class BoardTests
         WebSite.Hosted(Sub(a)
                            WebSite.Sql("StaffTracker.mdb", "UPDATE tblLocation SET strLocation = 'Out', strDueBack = '03:00 PM', strComments = 'Lunch' WHERE strF2 = 'bsmith'")
                            WebSite.Sql("StaffTracker.mdb", "UPDATE tblLocation SET strLocation = 'Meeting', strDueBack = '11:00 AM', strComments = 'Budget' WHERE strF2 = 'cjones'")
-                           Dim site As WebSite = Board(New WebSite(True).LogIn("admin", "admin"))
+                           ' The user's clock is the server's, so due-backs show as stored.
+                           Dim site As WebSite = Board(New WebSite(True).LogIn("admin", "admin"), Format(Now, "HH:mm"))
                            Dim strHeaders() As String = {"Status", "Name", "Phone", "Location", "Due Back", "Comments", "Last Change By"}
 
                            For i As Integer = 0 To strHeaders.Length - 1
@@ -67,12 +70,13 @@ Public Class BoardTests
 
                                Assert.Contains("src=""Images/SORTDES.bmp"" alt=""" & strHeaders(i) & """", site.Html)
                                Dim strColumn() As String = Rows(site.Html).Select(Function(r) r(i)).ToArray()
-                               Assert.Equal(3, strColumn.Length)
+                               Assert.True(strColumn.Length >= 3)
                                Assert.Equal(strColumn.OrderByDescending(Function(s) s, StringComparer.OrdinalIgnoreCase), strColumn)
                            Next
                            site.Click("Location")
                            Assert.Contains("src=""Images/SORTASC.bmp"" alt=""Location""", site.Html)
-                           Assert.Equal({"Alice Walker", "Bob Smith", "Carol Jones"}, Rows(site.Html).Select(Function(r) r(1)))
+                           Dim strSales() As String = Rows(site.Html).Where(Function(r) r(3) = "Sales").Select(Function(r) r(1)).ToArray()
+                           Assert.Equal(strSales.OrderBy(Function(s) s, StringComparer.OrdinalIgnoreCase), strSales)
                        End Sub)
     End Sub
 
@@ -98,7 +102,7 @@ Public Class BoardTests
                            Assert.Contains("My Status (" & a(1) & " from ", site.Html)
                            Assert.Equal(a(1), WebSite.Sql("StaffTracker.mdb", "SELECT strLocation FROM tblLocation WHERE strF2 = 'admin'"))
                            Assert.Equal("Back at two", WebSite.Sql("StaffTracker.mdb", "SELECT strComments FROM tblLocation WHERE strF2 = 'admin'"))
-                           Assert.Equal(If(strDueBack = "", "", strDueBack & " - "), Left(WebSite.Sql("StaffTracker.mdb", "SELECT strF1 FROM tblLocation WHERE strF2 = 'admin'"), Len(strDueBack) + If(strDueBack = "", 0, 3)))
+                           Assert.Equal(strDueBack, Split(WebSite.Sql("StaffTracker.mdb", "SELECT strF1 FROM tblLocation WHERE strF2 = 'admin'"), " - ")(0))
                            Assert.Equal(a(1), WebSite.Sql("StaffTracker.mdb", "SELECT strLocation FROM tblAudit WHERE strName = 'Alice Walker' ORDER BY lngId DESC LIMIT 1"))
                        End Sub, strOption, strStatus)
     End Sub

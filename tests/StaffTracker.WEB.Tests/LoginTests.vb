@@ -1,10 +1,9 @@
-Imports System.Text.RegularExpressions
 Imports System.Web
 Imports Xunit
 
 ' Log-in (login.aspx), the demo reminder and the start-up error page. Over HTTP against the site
-' "bash start.sh web" started, whose shipped data is a demo installation past its trial; the jobs
-' that need other data run in-process on the private copy.
+' "bash start.sh web" started (the shipped data is a demo installation); the jobs that need other
+' data run in-process on the private copy.
 Public Class LoginTests
 
     <Fact>
@@ -40,39 +39,48 @@ Public Class LoginTests
         Assert.Contains("Registration Reminder (" & strStaffID & ")", site.Html)
     End Sub
 
-    <Fact>
-    Public Sub DemoReminder_PastTheTrial_CountsDownFiveSecondsEachRequest()
-        Dim site As WebSite = New WebSite().LogIn("admin", "admin")
-        Dim intDays As Integer = CInt(Regex.Match(site.Html, "using Staff Tracker.WEB for (\d+) days").Groups(1).Value)
-
-        Assert.True(intDays > 30)
-        Assert.Contains("Demo version will start in #" & (intDays + 30) & " seconds.", site.Html)
-        Assert.Matches("disabled=""disabled""[^>]*id=""btnContinue""", site.Html)
-        Assert.Contains("document.forms[0].submit()", site.Html)
-
-        site.PostBack("")
-
-        Assert.Contains("Demo version will start in #" & (intDays + 25) & " seconds.", site.Html)
-    End Sub
+    ' Logs in to a demo installation (tblRego IsDemo, NagDays 30) whose staff records are days old;
+    ' the records get their own dates back after the log-in.
+    Private Shared Function LogInToDemo(ByVal intDays As Integer) As WebSite
+        WebSite.Sql("StaffTrackerSystem.mdb", "UPDATE tblRego SET IsDemo = -1, NagDays = 30")
+        WebSite.Sql("StaffTrackerSystem.mdb", "CREATE TABLE zzCreated AS SELECT lngStaffId, [Creation Date] AS d FROM tblStaff")
+        WebSite.Sql("StaffTrackerSystem.mdb", "UPDATE tblStaff SET [Creation Date] = ?", Now.AddDays(-intDays))
+        Try
+            Return New WebSite(True).LogIn("admin", "admin")
+        Finally
+            WebSite.Sql("StaffTrackerSystem.mdb", "UPDATE tblStaff SET [Creation Date] = (SELECT d FROM zzCreated WHERE zzCreated.lngStaffId = tblStaff.lngStaffId)")
+            WebSite.Sql("StaffTrackerSystem.mdb", "DROP TABLE zzCreated")
+        End Try
+    End Function
 
     <Fact>
     Public Sub DemoReminder_InTheTrial_ContinueOpensTheMainMenu()
         WebSite.Hosted(Sub(a)
-                           Dim objCreated As Object = WebSite.Sql("StaffTrackerSystem.mdb", "SELECT MIN([Creation Date]) FROM tblStaff")
-                           WebSite.Sql("StaffTrackerSystem.mdb", "UPDATE tblStaff SET [Creation Date] = ?", Now.AddDays(-12))
-                           Try
-                               Dim site As WebSite = New WebSite(True).LogIn("admin", "admin")
+                           Dim site As WebSite = LogInToDemo(12)
 
-                               Assert.Contains("This is day 12 of your demo license, you have 18 days left", site.Html)
-                               site.Click("btnContinue")
-                               Assert.Contains("url='wfrmMainMenu.aspx?t='", site.Html)
+                           Assert.Contains("This is day 12 of your demo license, you have 18 days left", site.Html)
+                           site.Click("btnContinue")
+                           Assert.Contains("url='wfrmMainMenu.aspx?t='", site.Html)
 
-                               ' The main menu stops at its licence check: the seed holds no valid registration.
-                               site.Open("wfrmMainMenu.aspx?t=" & Format(Now, "HH:mm"))
-                               Assert.Contains("Staff Tracker.WEB detected invalid registration details (E20006).", site.Html)
-                           Finally
-                               WebSite.Sql("StaffTrackerSystem.mdb", "UPDATE tblStaff SET [Creation Date] = ?", objCreated)
-                           End Try
+                           ' The main menu stops at its licence check: the seed holds no valid registration.
+                           site.Open("wfrmMainMenu.aspx?t=" & Format(Now, "HH:mm"))
+                           Assert.Contains("Staff Tracker.WEB detected invalid registration details (E20006).", site.Html)
+                       End Sub)
+    End Sub
+
+    ' Past the trial the Continue button waits days + 30 seconds, 5 seconds a request.
+    <Fact>
+    Public Sub DemoReminder_PastTheTrial_CountsDown()
+        WebSite.Hosted(Sub(a)
+                           Dim site As WebSite = LogInToDemo(40)
+
+                           Assert.Contains("You have been using Staff Tracker.WEB for 40 days.", site.Html)
+                           Assert.Contains("Demo version will start in #70 seconds.", site.Html)
+                           Assert.Matches("disabled=""disabled""[^>]*id=""btnContinue""", site.Html)
+                           Assert.Contains("document.forms[0].submit()", site.Html)
+
+                           site.PostBack("")
+                           Assert.Contains("Demo version will start in #65 seconds.", site.Html)
                        End Sub)
     End Sub
 

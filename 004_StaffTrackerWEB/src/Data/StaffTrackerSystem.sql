@@ -75,11 +75,11 @@ INSERT INTO tblSystem VALUES ('example.com', 'stafftracker@example.com', 2, 0, -
 INSERT INTO tblRego VALUES ('Example Pty Ltd', '1 Example Street', 'Adelaide SA 5000', '08 8000 0000', '08 8000 0001', '', 5, '', '', '', -1, 30);
 
 INSERT INTO tblStaff ([Staff ID], [Password], [Title], [Surname], [strFirstName], [Phone Number], [Position], [Employment Type], [Supervisor Rights], [ModifyOther], [Creation Date], [Last Modification Date])
-    VALUES ('admin', 'admin', 'Ms', 'Walker', 'Alice', 'Administration', '201', '1', -1, -1, '2024-01-01 00:00:00', '2024-01-01 00:00:00');
+    VALUES ('admin', 'admin', 'Ms', 'Walker', 'Alice', 'Administration', '201', '1', -1, -1, datetime('now', 'localtime'), datetime('now', 'localtime'));
 INSERT INTO tblStaff ([Staff ID], [Password], [Title], [Surname], [strFirstName], [Phone Number], [Position], [Employment Type], [Supervisor Rights], [ModifyOther], [Creation Date], [Last Modification Date])
-    VALUES ('bsmith', '', 'Mr', 'Smith', 'Bob', 'Sales', '202', '0', 0, 0, '2024-01-01 00:00:00', '2024-01-01 00:00:00');
+    VALUES ('bsmith', '', 'Mr', 'Smith', 'Bob', 'Sales', '202', '0', 0, 0, datetime('now', 'localtime'), datetime('now', 'localtime'));
 INSERT INTO tblStaff ([Staff ID], [Password], [Title], [Surname], [strFirstName], [Phone Number], [Position], [Employment Type], [Supervisor Rights], [ModifyOther], [Creation Date], [Last Modification Date])
-    VALUES ('cjones', '', 'Ms', 'Jones', 'Carol', 'Sales', '203', '0', 0, 0, '2024-01-01 00:00:00', '2024-01-01 00:00:00');
+    VALUES ('cjones', '', 'Ms', 'Jones', 'Carol', 'Sales', '203', '0', 0, 0, datetime('now', 'localtime'), datetime('now', 'localtime'));
 
 INSERT INTO tblDepartment (strDepartmentName, strComment) VALUES ('Administration', 'Office and management');
 INSERT INTO tblDepartment (strDepartmentName, strComment) VALUES ('Sales', 'Sales team');
