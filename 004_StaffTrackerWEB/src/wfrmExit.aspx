@@ -18,7 +18,7 @@
 <tr><td colspan="2"><asp:Label id="Label1" runat="server">Due Back</asp:Label>
 <asp:DropDownList id="txtDueBack" runat="server" AutoPostBack="True" Width="100px"></asp:DropDownList></td>
 <td colspan="4"><asp:Label id="Label2" runat="server">Comments</asp:Label>
-<asp:TextBox id="txtComments" runat="server" AutoPostBack="True" Width="400px"></asp:TextBox></td></tr>
+<asp:TextBox id="txtComments" runat="server" Width="400px"></asp:TextBox></td></tr>
 <tr><td colspan="6" align="center"><asp:Label id="lblWarn" runat="server" ForeColor="Red" Visible="False">Please enter a due back time</asp:Label></td></tr>
 <tr><td colspan="6" align="center"><asp:Button id="btnUpdate" runat="server" Text="Exit" Width="80px"></asp:Button>
 <asp:Button id="btnCancel" runat="server" Text="Cancel" Width="80px"></asp:Button></td></tr>
