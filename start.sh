@@ -32,7 +32,7 @@ case "${1:-}" in
       export DISPLAY=":$(cat .run/server.display)"
     fi
     rm -f .run/server.pid
-    ( mono 004_StaffTrackerWEB/src/bin/StaffTrackerSERVER.exe & echo $! >.run/server.pid; wait $!
+    ( mono 004_StaffTrackerWEB/src/bin/StaffTrackerSERVER.exe & echo $! >.run/server.pid; wait $! || true
       [ -z "${xvfb:-}" ] || kill $xvfb ) >.run/server.log 2>&1 &
     while [ ! -s .run/server.pid ]; do sleep 0.2; done
     echo "Staff Tracker Server is running on DISPLAY $DISPLAY (process $(cat .run/server.pid)); it stops from its Quit button, or: kill $(cat .run/server.pid)";;
