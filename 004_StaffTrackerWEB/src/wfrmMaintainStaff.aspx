@@ -1,7 +1,7 @@
 <%@ Page AutoEventWireup="false" Inherits="StaffTracker.WEB.wfrmMaintainStaff" %>
 <html>
 <body style="font-family: Arial; font-size: 10pt">
-<form id="Form1" method="post" runat="server">
+<form id="Form1" method="post" runat="server" defaultbutton="btnUpdate">
 <table width="670" cellpadding="3">
 <tr><td><asp:Label id="Label1" runat="server">Staff ID:</asp:Label></td><td><asp:TextBox id="txtStaffID" runat="server" Width="150px" MaxLength="50"></asp:TextBox></td>
 <td><asp:Label id="Label2" runat="server">Title:</asp:Label></td><td><asp:DropDownList id="cboTitle" runat="server" Width="80px"></asp:DropDownList></td></tr>

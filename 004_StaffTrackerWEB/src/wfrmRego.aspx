@@ -13,9 +13,9 @@
 <td><asp:Label id="Label5" runat="server">Fax</asp:Label></td><td><asp:TextBox id="Text5" runat="server" MaxLength="20"></asp:TextBox></td></tr>
 <tr><td><asp:Label id="Label6" runat="server">Registration number</asp:Label></td><td><asp:TextBox id="txtRegoNo" runat="server"></asp:TextBox></td>
 <td><asp:Label id="Label7" runat="server">Authorisation code</asp:Label></td><td><asp:TextBox id="Text6" runat="server"></asp:TextBox></td></tr>
-<tr><td><asp:Label id="Label8" runat="server">Number of users</asp:Label></td><td><asp:TextBox id="txtNumUser" runat="server" AutoPostBack="True" Width="60px"></asp:TextBox></td>
+<tr><td><asp:Label id="Label8" runat="server">Number of users</asp:Label></td><td><asp:TextBox id="txtNumUser" runat="server" Width="60px"></asp:TextBox></td>
 <td><asp:CheckBox id="chkIsDemo" runat="server" Text="Demo" AutoPostBack="True"></asp:CheckBox></td>
-<td><asp:Label id="Label10" runat="server">Days</asp:Label> <asp:TextBox id="txtNagDays" runat="server" AutoPostBack="True" Width="60px"></asp:TextBox></td></tr>
+<td><asp:Label id="Label10" runat="server">Days</asp:Label> <asp:TextBox id="txtNagDays" runat="server" Width="60px"></asp:TextBox></td></tr>
 <tr><td colspan="2"><asp:CheckBox id="CheckBox1" runat="server" Text="Web Module"></asp:CheckBox></td><td colspan="2"><asp:TextBox id="WebRegoNo" runat="server"></asp:TextBox></td></tr>
 <tr><td colspan="2"><asp:CheckBox id="Check3d1" runat="server" Text="Premium Option"></asp:CheckBox></td><td colspan="2"><asp:TextBox id="SysRegoNo" runat="server"></asp:TextBox></td></tr>
 <tr><td colspan="4"><asp:Label id="lblWarn" runat="server" Width="100%" ForeColor="Red" Visible="False"></asp:Label></td></tr>
