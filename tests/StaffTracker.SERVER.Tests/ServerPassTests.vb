@@ -129,6 +129,17 @@ Public Class ServerPassTests
         Assert.Null(Status("No Id"))
     End Sub
 
+    ' The web adds a new staff member's row with no due back (wfrmMaintainStaff), which the pass reads.
+    <Fact>
+    Public Sub ARowAddedByTheWebWithoutADueBackDoesNotStopThePass()
+        Exec(ContFN, "INSERT INTO tblLocation (strLocation, strName, strLastChangeBy, strF2) VALUES ('Unknown', 'Web Added', @0, 'admin')", Stamp(Now))
+        AddAudit("Eight Days", 8)
+
+        RunPass()
+
+        Assert.Empty(Exec(ContFN, "SELECT * FROM tblAudit WHERE strName = 'Eight Days'"))
+    End Sub
+
     ' The walk through tblStaff then starts with "No current record" (3021), which the pass skips.
     <Fact>
     Public Sub WithNoStaffLeftThePassRemovesEveryLocationRow()
