@@ -5,6 +5,13 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all LD_LIBRARY_PATH="$PWD/stubs/Win32/lib${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
+# Writes INI file $2 from its template $1 when it is absent: INI files name folders by full path,
+# so @WEB_DIR@ becomes the web app's folder of this checkout.
+ini_from() {
+  [ -f "$2" ] && return
+  local ini; ini=$(<"$1")
+  printf '%s\n' "${ini//@WEB_DIR@/"$PWD/004_StaffTrackerWEB/src/"}" >"$2"
+}
 case "${1:-}" in
   data)
     d=004_StaffTrackerWEB/src/Data
@@ -15,11 +22,7 @@ case "${1:-}" in
         mv "$d/$db.new.mdb" "$d/$db.mdb"
       fi
     done
-    if [ ! -f "$d/Staff Tracker.ini" ]; then
-      # The INI names its folders by full path: those of this checkout.
-      ini=$(<"$d/Staff Tracker.ini.template"); web="$PWD/004_StaffTrackerWEB/src/"
-      printf '%s\n' "${ini//@WEB_DIR@/"$web"}" >"$d/Staff Tracker.ini"
-    fi
+    ini_from "$d/Staff Tracker.ini.template" "$d/Staff Tracker.ini"
     ;;
   server)
     bash start.sh data
@@ -53,11 +56,8 @@ case "${1:-}" in
   gprs)
     bash start.sh data
     g=003_StaffTrackerGPRS/src
-    if [ ! -f "$g/Staff Tracker GPRS.ini" ]; then
-      # SystemPath names the web app's folder of this checkout, whose Data/ the phone app shares.
-      ini=$(<"$g/Staff Tracker GPRS.ini.template"); web="$PWD/004_StaffTrackerWEB/src/"
-      printf '%s\n' "${ini//@WEB_DIR@/"$web"}" >"$g/Staff Tracker GPRS.ini"
-    fi
+    # SystemPath names the web app's folder, whose Data/ the phone app shares.
+    ini_from "$g/Staff Tracker GPRS.ini.template" "$g/Staff Tracker GPRS.ini"
     bash serve.sh start "$g" 8083
     echo "Staff Tracker GPRS: http://127.0.0.1:8083/mwfrmSplash.aspx";;
   stop-gprs)

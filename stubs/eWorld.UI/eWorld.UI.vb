@@ -3,36 +3,44 @@
 ' only the members Staff Tracker.WEB uses. Each renders an HTML input (or a panel with a hidden
 ' state field) and takes its value back from the postback.
 
-' A date box: <input type="date">
-Public Class CalendarPopup
+' An HTML <input> of a date or time type: it shows its value in the first of its formats and
+' takes back a posted value given in any of them.
+Public MustInherit Class DateTimeInput
     Inherits WebControl
     Implements IPostBackDataHandler
 
-    Public Sub New()
+    Private ReadOnly mstrType As String
+    Private ReadOnly mintStyles As DateTimeStyles
+    Private ReadOnly mstrFormats() As String
+
+    Protected Sub New(ByVal strType As String, ByVal intStyles As DateTimeStyles, ByVal ParamArray strFormats() As String)
         MyBase.New(HtmlTextWriterTag.Input)
+        mstrType = strType
+        mintStyles = intStyles
+        mstrFormats = strFormats
     End Sub
 
-    Public Property SelectedDate() As DateTime
+    Protected Property DateTimeValue() As DateTime
         Get
-            Return CDate(ViewState("SelectedDate"))
+            Return CDate(ViewState("DateTimeValue"))
         End Get
         Set(ByVal Value As DateTime)
-            ViewState("SelectedDate") = Value
+            ViewState("DateTimeValue") = Value
         End Set
     End Property
 
     Protected Overrides Sub AddAttributesToRender(ByVal writer As HtmlTextWriter)
-        writer.AddAttribute(HtmlTextWriterAttribute.Type, "date")
+        writer.AddAttribute(HtmlTextWriterAttribute.Type, mstrType)
         writer.AddAttribute(HtmlTextWriterAttribute.Name, UniqueID)
-        writer.AddAttribute(HtmlTextWriterAttribute.Value, SelectedDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture))
+        writer.AddAttribute(HtmlTextWriterAttribute.Value, DateTimeValue.ToString(mstrFormats(0), CultureInfo.InvariantCulture))
         MyBase.AddAttributesToRender(writer)
     End Sub
 
     Private Function LoadPostData(ByVal postDataKey As String, ByVal postCollection As NameValueCollection) As Boolean Implements IPostBackDataHandler.LoadPostData
         Dim datPosted As DateTime
 
-        If DateTime.TryParseExact(postCollection(postDataKey), "yyyy-MM-dd", CultureInfo.InvariantCulture, DateTimeStyles.None, datPosted) Then
-            SelectedDate = datPosted
+        If DateTime.TryParseExact(postCollection(postDataKey), mstrFormats, CultureInfo.InvariantCulture, mintStyles, datPosted) Then
+            DateTimeValue = datPosted
         End If
         Return False
     End Function
@@ -41,42 +49,40 @@ Public Class CalendarPopup
     End Sub
 End Class
 
-' A time box: <input type="time">; the time comes back on day 1 (as CDate("08:00 AM") gives)
-Public Class TimePicker
-    Inherits WebControl
-    Implements IPostBackDataHandler
+' A date box: <input type="date">
+Public Class CalendarPopup
+    Inherits DateTimeInput
 
     Public Sub New()
-        MyBase.New(HtmlTextWriterTag.Input)
+        MyBase.New("date", DateTimeStyles.None, "yyyy-MM-dd")
+    End Sub
+
+    Public Property SelectedDate() As DateTime
+        Get
+            Return DateTimeValue
+        End Get
+        Set(ByVal Value As DateTime)
+            DateTimeValue = Value
+        End Set
+    End Property
+End Class
+
+' A time box: <input type="time">; the time comes back on day 1 (as CDate("08:00 AM") gives)
+Public Class TimePicker
+    Inherits DateTimeInput
+
+    Public Sub New()
+        MyBase.New("time", DateTimeStyles.NoCurrentDateDefault, "HH:mm", "HH:mm:ss")
     End Sub
 
     Public Property SelectedTime() As DateTime
         Get
-            Return CDate(ViewState("SelectedTime"))
+            Return DateTimeValue
         End Get
         Set(ByVal Value As DateTime)
-            ViewState("SelectedTime") = Value
+            DateTimeValue = Value
         End Set
     End Property
-
-    Protected Overrides Sub AddAttributesToRender(ByVal writer As HtmlTextWriter)
-        writer.AddAttribute(HtmlTextWriterAttribute.Type, "time")
-        writer.AddAttribute(HtmlTextWriterAttribute.Name, UniqueID)
-        writer.AddAttribute(HtmlTextWriterAttribute.Value, SelectedTime.ToString("HH:mm", CultureInfo.InvariantCulture))
-        MyBase.AddAttributesToRender(writer)
-    End Sub
-
-    Private Function LoadPostData(ByVal postDataKey As String, ByVal postCollection As NameValueCollection) As Boolean Implements IPostBackDataHandler.LoadPostData
-        Dim datPosted As DateTime
-
-        If DateTime.TryParseExact(postCollection(postDataKey), New String() {"HH:mm", "HH:mm:ss"}, CultureInfo.InvariantCulture, DateTimeStyles.NoCurrentDateDefault, datPosted) Then
-            SelectedTime = datPosted
-        End If
-        Return False
-    End Function
-
-    Private Sub RaisePostDataChangedEvent() Implements IPostBackDataHandler.RaisePostDataChangedEvent
-    End Sub
 End Class
 
 ' A panel whose contents a click on its +/- toggle shows or hides. The state travels in a hidden
