@@ -12,6 +12,10 @@ ini_from() {
   local ini; ini=$(<"$1")
   printf '%s\n' "${ini//@WEB_DIR@/"$PWD/004_StaffTrackerWEB/src/"}" >"$2"
 }
+# Builds everything (bash build.sh) when a program's build output $1 is absent.
+built() {
+  [ -f "$1" ] || bash build.sh
+}
 case "${1:-}" in
   data)
     d=004_StaffTrackerWEB/src/Data
@@ -25,6 +29,7 @@ case "${1:-}" in
     ini_from "$d/Staff Tracker.ini.template" "$d/Staff Tracker.ini"
     ;;
   server)
+    built 004_StaffTrackerWEB/src/bin/StaffTrackerSERVER.exe
     bash start.sh data
     mkdir -p .run
     if [ -z "${DISPLAY:-}" ]; then
@@ -40,20 +45,20 @@ case "${1:-}" in
     while [ ! -s .run/server.pid ]; do sleep 0.2; done
     echo "Staff Tracker Server is running on DISPLAY $DISPLAY (process $(cat .run/server.pid)); it stops from its Quit button, or: kill $(cat .run/server.pid)";;
   example)
-    # The example site takes the library from its build (bash build.sh) into its bin/.
-    mkdir -p 001_GarsaViaWebUISmartLinks/example/bin
-    cp 001_GarsaViaWebUISmartLinks/src/bin/Debug/GarsaVia.Web.UI.SmartLinks.dll 001_GarsaViaWebUISmartLinks/example/bin/
+    built 001_GarsaViaWebUISmartLinks/example/bin/GarsaVia.Web.UI.SmartLinks.dll
     bash serve.sh start 001_GarsaViaWebUISmartLinks/example 8081
     echo "SmartLinks example: http://127.0.0.1:8081/Default.aspx";;
   stop-example)
     bash serve.sh stop 8081;;
   web)
+    built 004_StaffTrackerWEB/src/bin/StaffTracker.WEB.dll
     bash start.sh data
     bash serve.sh start 004_StaffTrackerWEB/src 8082
     echo "Staff Tracker.WEB: http://127.0.0.1:8082/wfrmLoadLogin.aspx";;
   stop-web)
     bash serve.sh stop 8082;;
   gprs)
+    built 003_StaffTrackerGPRS/src/bin/StaffTrackerGPRS.dll
     bash start.sh data
     g=003_StaffTrackerGPRS/src
     # SystemPath names the web app's folder, whose Data/ the phone app shares.

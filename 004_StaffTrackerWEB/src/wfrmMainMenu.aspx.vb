@@ -635,6 +635,9 @@ Public Class wfrmMainMenu
 			If rsCheck.Read Then
 				strTempState = getDBFieldString(rsCheck, 0)
 				strTempDueBack = getDBFieldString(rsCheck, 1)
+				' Due-back is stored in server time: it is turned into the user's time, as the grid shows
+				' it, before it is compared with the list and selected.
+				If strTempDueBack <> "" And strTempDueBack <> "Other" Then strTempDueBack = mfGetDueBack(strTempDueBack)
 				strTempComments = getDBFieldString(rsCheck, 2)
 
 				' The stored row may have been changed by someone else. The form is reloaded from
@@ -804,7 +807,8 @@ Public Class wfrmMainMenu
 			intDueback = txtDueBack.SelectedIndex
 		End If
 		' The session keeps the index the user picked, not the shifted one. Restoring the list at
-		' load and comparing at 593 both use this unshifted index.
+		' load uses this index, and msExecuteQuery compares it with the stored due-back in the
+		' user's time.
 		Session("userdueback") = txtDueBack.SelectedIndex
 
 		Session("usercomments") = txtComments.Text

@@ -10,7 +10,7 @@
 <tr><td><asp:Label id="Label5" runat="server">Department:</asp:Label></td><td><asp:DropDownList id="cboDepartment" runat="server" Width="154px"></asp:DropDownList></td>
 <td><asp:Label id="Label6" runat="server">Phone / Ext:</asp:Label></td><td><asp:TextBox id="txtPhone" runat="server" Width="150px" MaxLength="50"></asp:TextBox></td></tr>
 <tr><td><asp:Label id="Label7" runat="server">Password:</asp:Label></td><td><asp:TextBox id="txtPassword" runat="server" Width="150px" MaxLength="50"></asp:TextBox>
-<asp:ImageButton id="btnClearPassword" runat="server" ImageUrl="Images/ClearPassword.svg" ImageAlign="AbsMiddle" AlternateText="Clear" ToolTip="Click here to clear the password."></asp:ImageButton>
+<asp:ImageButton id="btnClearPassword" runat="server" ImageUrl="Images/ClearPassword.bmp" ImageAlign="AbsMiddle" AlternateText="Clear" ToolTip="Click here to clear the password."></asp:ImageButton>
 <asp:Label id="lblPassword" runat="server" Visible="False"></asp:Label></td>
 <td colspan="2"><asp:CheckBox id="chkPasswordForWeb" runat="server" Text="Password required for web access"></asp:CheckBox></td></tr>
 <tr><td colspan="2"><asp:CheckBox id="chkSuperRights" runat="server" Text="Supervisor rights"></asp:CheckBox></td>

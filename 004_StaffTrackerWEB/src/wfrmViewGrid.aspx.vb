@@ -119,6 +119,7 @@ Public Class wfrmViewGrid
                 gstrErrorMsg = "Staff Tracker.WEB detected invalid registration details (E160006)."
                 Session.Add("txtWarn", gstrErrorMsg)
                 msExitWithError()
+                Exit Sub
             Else
                 If Not gbolPremiumOk Then
                     Session.Add("txtWarn", "Sorry, this feature is only available to registered users who have the Premium Option enabled." & _
@@ -193,7 +194,9 @@ Public Class wfrmViewGrid
     End Sub
 
     Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
-        msExecuteQuery()
+        ' A page that Page_Load left with an error (no passed check) shows no rows, and its error
+        ' stays the one the error page shows.
+        If ViewState("validrego") <> "" Then msExecuteQuery()
     End Sub
     ' // Query the database and build the listview
     Private Sub msExecuteQuery()

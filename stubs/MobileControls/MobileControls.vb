@@ -103,7 +103,6 @@ Namespace System.Web.UI.MobileControls
                 Return If(ViewState("Size"), 0)
             End Get
             Set(ByVal Value As Integer)
-                If Value < 0 Then Throw New ArgumentOutOfRangeException("Size")
                 ViewState("Size") = Value
             End Set
         End Property
@@ -270,7 +269,6 @@ Namespace System.Web.UI.MobileControls
                 Return -1
             End Get
             Set(ByVal Value As Integer)
-                If Value < -1 OrElse Value >= mItems.Count Then Throw New ArgumentOutOfRangeException("SelectedIndex")
                 For i As Integer = 0 To mItems.Count - 1
                     mItems(i).Selected = (i = Value)
                 Next

@@ -1,5 +1,6 @@
 using System.IO;
 using System.Net;
+using System.Text;
 using System.Text.RegularExpressions;
 using System.Xml;
 using Xunit;
@@ -28,6 +29,28 @@ namespace SmartLinks.Tests
 			return tree;
 		}
 
+		/// <summary>
+		/// The node tree of the client script, as "(first string argument, children...)" for each
+		/// node constructor call of the structure the menu is created with.
+		/// </summary>
+		static string ScriptTree(string page)
+		{
+			string structure = Regex.Match(page, @"var _\d+=(_\d+\(.*?\));\n").Groups[1].Value;
+			StringBuilder tree = new StringBuilder();
+			bool named = true;
+			foreach (Match token in Regex.Matches(structure, "\"(?:[^\"\\\\]|\\\\.)*\"|[()]"))
+			{
+				if (token.Value == "(")
+					named = false;
+				else if (token.Value != ")" && named)
+					continue;
+				else if (token.Value != ")")
+					named = true;
+				tree.Append(token.Value.Trim('"'));
+			}
+			return tree.ToString();
+		}
+
 		[Fact]
 		public void PageScriptNamesEveryItemOfTheXmlFile()
 		{
@@ -35,7 +58,7 @@ namespace SmartLinks.Tests
 			menu.Load(Path.Combine(Path.GetDirectoryName(typeof(ExampleTests).Assembly.Location),
 				"../../../../001_GarsaViaWebUISmartLinks/example/menu.xml"));
 
-			Assert.Equal("(sllmh" + Tree(menu.DocumentElement) + ")", MenuLinkTests.ScriptTree(Get("Default.aspx")));
+			Assert.Equal("(sllmh" + Tree(menu.DocumentElement) + ")", ScriptTree(Get("Default.aspx")));
 		}
 
 		[Fact]
@@ -44,6 +67,12 @@ namespace SmartLinks.Tests
 			string url = Regex.Match(Get("Default.aspx"), "_\\d+\\(\"Staff.csv\",\"([^\"]+)\"").Groups[1].Value;
 
 			Assert.Contains("<span id=\"Clicked\">fileRecent2</span>", Get(url));
+		}
+
+		[Fact]
+		public void ClickOnAnItemNoLongerInTheMenuRaisesNothing()
+		{
+			Assert.Contains("<span id=\"Clicked\"></span>", Get("Default.aspx?Menu=gone"));
 		}
 	}
 }

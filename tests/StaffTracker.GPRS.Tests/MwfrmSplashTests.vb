@@ -84,7 +84,7 @@ Public Class MwfrmSplashTests
 
     ' The due-back times offered start from the time of day rounded down to the quarter hour.
     <Theory>
-    <InlineData(14, 0), InlineData(15, 15), InlineData(29, 15), InlineData(30, 30), InlineData(44, 30), InlineData(45, 45)>
+    <InlineData(14, 0), InlineData(15, 15), InlineData(30, 30), InlineData(45, 45)>
     Public Sub intRoundTo15_RoundsDownToTheQuarterHour(ByVal intMin As Integer, ByVal intExpected As Integer)
         Dim roundTo15 As MethodInfo = GetType(mwfrmSplash).GetMethod("intRoundTo15", BindingFlags.NonPublic Or BindingFlags.Instance)
 

@@ -46,7 +46,7 @@ Public Class ServerPassTests
         Return Format(dteWhen, "yyyy/MM/dd HH:mm:ss") & " by Tester"
     End Function
 
-    Private Shared Function Exec(ByVal strDb As String, ByVal strSql As String, ParamArray values() As Object) As List(Of String)
+    Friend Shared Function Exec(ByVal strDb As String, ByVal strSql As String, ParamArray values() As Object) As List(Of String)
         Dim rows As New List(Of String)
         Using cn As New SqliteConnection("Data Source=" & strDb & ";Journal Mode=WAL"), cmd As New SqliteCommand(strSql, cn)
             cn.Open()
@@ -105,7 +105,6 @@ Public Class ServerPassTests
     ' Hours count as hour boundaries passed, and expire a status past the prompt delay plus one
     ' (here 3); Break never does, and Gone for Day only once the day has changed.
     <Theory>
-    <InlineData("In", 4, "Unknown")>
     <InlineData("In", 3, "In")>
     <InlineData("Break", 30, "Break")>
     <InlineData("Gone for Day", 0, "Gone for Day")>

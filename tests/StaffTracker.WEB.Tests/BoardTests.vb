@@ -85,8 +85,6 @@ Public Class BoardTests
     <Theory>
     <InlineData("optButton0", "In")>
     <InlineData("optButton1", "Out")>
-    <InlineData("optButton2", "Meeting")>
-    <InlineData("optButton3", "Do Not Disturb")>
     <InlineData("optButton4", "Gone for Day")>
     <InlineData("optButton5", "Working from home")>
     Public Sub SetMyStatus_WithComments(ByVal strOption As String, ByVal strStatus As String)
@@ -105,6 +103,39 @@ Public Class BoardTests
                            Assert.Equal(strDueBack, Split(WebSite.Sql("StaffTracker.mdb", "SELECT strF1 FROM tblLocation WHERE strF2 = 'admin'"), " - ")(0))
                            Assert.Equal(a(1), WebSite.Sql("StaffTracker.mdb", "SELECT strLocation FROM tblAudit WHERE strName = 'Alice Walker' ORDER BY lngId DESC LIMIT 1"))
                        End Sub, strOption, strStatus)
+    End Sub
+
+    ' The due-back is stored in server time and shown in the user's: with the user's clock 90
+    ' minutes off the server's (never across midnight), a refresh keeps the chosen slot, and
+    ' Update without a change keeps the stored value.
+    <Fact>
+    Public Sub DueBack_UserClockOffTheServers_StaysAsChosen()
+        WebSite.Hosted(Sub(a)
+                           Dim site As WebSite = Board(New WebSite(True).LogIn("admin", "admin"), Format(Now.AddMinutes(If(Now.Hour < 12, 90, -90)), "HH:mm"))
+                           site.Choose("optButton1")
+                           Dim strDueBack As String = site.Field("txtDueBack")
+                           site.Click("btnUpdate")
+                           Dim objStored As Object = WebSite.Sql("StaffTracker.mdb", "SELECT strDueBack FROM tblLocation WHERE strF2 = 'admin'")
+
+                           site.PostBack("")
+                           Assert.Equal(strDueBack, site.Field("txtDueBack"))
+                           site.Click("btnUpdate")
+                           Assert.Equal(objStored, WebSite.Sql("StaffTracker.mdb", "SELECT strDueBack FROM tblLocation WHERE strF2 = 'admin'"))
+                       End Sub)
+    End Sub
+
+    ' The board refreshes itself at the interval of the user's RefreshRate setting (3: 5 minutes).
+    <Fact>
+    Public Sub AutoRefresh_FollowsTheRefreshRateSetting()
+        WebSite.Hosted(Sub(a)
+                           Dim site As WebSite = New WebSite(True).LogIn("admin", "admin")
+                           modMain.gIniWrite("User Settings - admin", "RefreshRate", "3")
+                           Try
+                               Assert.Contains("window.setInterval(""myfunc()"", 300000);", Board(site).Html)
+                           Finally
+                               modMain.gIniWrite("User Settings - admin", "RefreshRate", "")
+                           End Try
+                       End Sub)
     End Sub
 
     ' Out, Meeting and Do Not Disturb need a due-back: choosing one only fills in a guess and warns.

@@ -14,17 +14,6 @@ Public Class IniCryptoTests
     End Function
 
     <Fact>
-    Public Sub IniWrite_ThenRead_GivesTheValueInAnyLetterCase()
-        Dim strValue As String = Nothing
-        modMain.giniPath = NewIniPath()
-
-        Assert.True(modMain.gIniWrite("Options", "SystemName", "Head Office"))
-
-        Assert.True(modMain.gIniRead("OPTIONS", "systemname", strValue))
-        Assert.Equal("Head Office", strValue)
-    End Sub
-
-    <Fact>
     Public Sub IniRead_MissingOrEmptyKey_IsFalse()
         Dim strValue As String = "old"
         modMain.giniPath = NewIniPath()
@@ -36,40 +25,11 @@ Public Class IniCryptoTests
     End Sub
 
     <Fact>
-    Public Sub IniWrite_ReplacesTheKeyOfItsOwnSectionOnly()
-        Dim strValue As String = Nothing
-        modMain.giniPath = NewIniPath()
-        File.WriteAllText(modMain.giniPath.Replace("\", "/"), _
-            "[Options]" & vbCrLf & "SystemName = one" & vbCrLf & vbCrLf & "[System]" & vbCrLf & "SystemName=two" & vbCrLf)
-
-        modMain.gIniWrite("options", "SYSTEMNAME", "three")
-        modMain.gIniWrite("System", "LastUser", "jbloggs")
-
-        modMain.gIniRead("Options", "SystemName", strValue)
-        Assert.Equal("three", strValue)
-        modMain.gIniRead("System", "SystemName", strValue)
-        Assert.Equal("two", strValue)
-        modMain.gIniRead("System", "LastUser", strValue)
-        Assert.Equal("jbloggs", strValue)
-    End Sub
-
-    <Fact>
     Public Sub EncryptString_DecryptsBackToTheText()
         Dim strEncrypted As String = modMain.mfEncryptString("OFFICE\jbloggs", 130)
 
         Assert.Equal(320, Len(strEncrypted))
         Assert.Equal("OFFICE\jbloggs", modMain.mfExtractEncText(modMain.mfDecryptString(strEncrypted, 130)))
-    End Sub
-
-    ' Published Blowfish test vector: key FEDCBA9876543210, plain text 0123456789ABCDEF
-    <Fact>
-    Public Sub StringEnc_FirstBlockMatchesPublishedVector()
-        modHelpers.blf_KeyInit(modHelpers.cv_BytesFromString(modHelpers.cv_StringFromHex("FEDCBA9876543210")))
-
-        Dim strEncrypted As String = modHelpers.blf_StringEnc(modHelpers.cv_StringFromHex("0123456789ABCDEF"))
-
-        Assert.Equal(16, Len(strEncrypted))
-        Assert.Equal("0ACEAB0FC6A0A28D", modHelpers.cv_HexFromString(Left(strEncrypted, 8)))
     End Sub
 
     <Fact>

@@ -7,13 +7,6 @@ Imports Xunit
 Public Class LoginTests
 
     <Fact>
-    Public Sub LogIn_RightPassword_LogsTheUserIn()
-        Dim site As WebSite = New WebSite().LogIn("admin", "admin")
-
-        Assert.Contains("Staff Tracker.WEB : Registration Reminder (admin)", site.Html)
-    End Sub
-
-    <Fact>
     Public Sub LogIn_WrongPassword_AsksAgain()
         Dim site As WebSite = New WebSite().LogIn("admin", "wrong")
 

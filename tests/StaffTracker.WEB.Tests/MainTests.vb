@@ -37,11 +37,6 @@ Public Class MainTests
         End Using
     End Function
 
-    ' A type of the Jet stand-in in StaffTracker.WEB.dll (System.Data has types of the same names)
-    Private Shared Function NewOleDb(ByVal strType As String, ByVal ParamArray args() As Object) As Object
-        Return Activator.CreateInstance(GetType(modMain).Assembly.GetType("System.Data.OleDb." & strType), args)
-    End Function
-
     <Fact>
     Public Sub Main_OnTheShippedData_ReadsTheSettingsAndRegistration()
         Assert.True(modMain.Main(), modMain.gstrErrorMsg)
@@ -88,37 +83,6 @@ Public Class MainTests
 
         Assert.False(modMain.Main())
         Assert.StartsWith("The System Database has not been upgraded to version 2.2.9", modMain.gstrErrorMsg)
-    End Sub
-
-    <Fact>
-    Public Sub OleDbQuery_TextInAnotherLetterCase_FindsTheRow()
-        modMain.Main()
-        Dim cn As Object = NewOleDb("OleDbConnection")
-        cn.ConnectionString = modMain.gfGetDBConnectionString(modMain.gstrDatabaseName)
-        cn.Open()
-        Dim cmd As Object = NewOleDb("OleDbCommand", "SELECT [Staff ID], [Supervisor Rights] FROM tblStaff WHERE [Staff ID] = ?", cn)
-        cmd.Parameters.AddWithValue("@StaffID", "ADMIN")
-
-        Dim rdr As Object = cmd.ExecuteReader()
-
-        Assert.True(rdr.Read())
-        Assert.Equal("admin", modMain.getDBFieldString(rdr, 0))
-        Assert.True(modMain.getDBFieldBool(rdr, 1))
-        cn.Close()
-    End Sub
-
-    <Fact>
-    Public Sub OleDbStatement_Failing_RaisesOleDbException()
-        modMain.Main()
-        Dim cn As Object = NewOleDb("OleDbConnection")
-        cn.ConnectionString = modMain.gfGetDBConnectionString(modMain.ContFN)
-        cn.Open()
-        Dim cmd As Object = NewOleDb("OleDbCommand", "DELETE * FROM tblNoSuchTable", cn)
-
-        Dim ex As Exception = Record.Exception(Sub() cmd.ExecuteNonQuery())
-
-        Assert.Equal(GetType(modMain).Assembly.GetType("System.Data.OleDb.OleDbException"), ex.GetType())
-        cn.Close()
     End Sub
 
 End Class

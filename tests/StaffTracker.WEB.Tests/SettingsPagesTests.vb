@@ -172,7 +172,29 @@ Public Class SettingsPagesTests
                        End Sub)
     End Sub
 
-    ' In a real run the seed's registration fails the check: the board closes and opens the error page.
+    ' Link to an existing installation: the file box holds the full path of the other INI file.
+    <Fact>
+    Public Sub DatabaseLink_AnotherStaffTrackerIni_SavedAndTheLogInOpens()
+        WebSite.Hosted(Sub(a)
+                           Dim strIni As String = IO.Path.GetTempPath() & "Staff Tracker.ini"
+                           IO.File.Copy(HttpRuntime.AppDomainAppPath & "Data/Staff Tracker.ini", strIni, True)
+                           Dim site As WebSite = New WebSite(True).LogIn("admin", "admin")
+                           Try
+                               site.Open("wfrmMaintainDatabaseLink.aspx").FillFile("File1", HttpRuntime.AppDomainAppPath & "web.config").Click("btnSave2")
+                               Assert.Contains("That is not a valid Staff Tracker.ini file.", site.Html)
+                               Assert.Null(Ini("Options", "AlternateINI"))
+
+                               site.FillFile("File1", strIni).Click("btnSave2")
+                               Assert.Equal(strIni, Ini("Options", "AlternateINI"))
+                               Assert.Contains("window.open('login.aspx'", site.Html)
+                           Finally
+                               modMain.giniPath = HttpRuntime.AppDomainAppPath & "Data/Staff Tracker.ini"
+                               modMain.gIniWrite("Options", "AlternateINI", "")
+                           End Try
+                       End Sub)
+    End Sub
+
+    ' In a real run the seed's registration fails the check: the board closes, sends no row and opens the error page.
     <Fact>
     Public Sub OtherSiteBoard_RealRun_RefusedByTheLicenceCheck()
         WebSite.Hosted(Sub(a)
@@ -180,6 +202,7 @@ Public Class SettingsPagesTests
                            site.Open("wfrmViewGrid.aspx?view=" & HttpUtility.UrlEncode(HttpRuntime.AppDomainAppPath & "Data/StaffTracker.mdb") & "&title=Head+Office")
 
                            Assert.Contains("window.open('wfrmErrorMsg.aspx'", site.Html)
+                           Assert.DoesNotContain(">Alice Walker</td>", site.Html)
                            Assert.Contains("invalid registration details (E160006)", site.Open("wfrmErrorMsg.aspx").Html)
                        End Sub)
     End Sub
