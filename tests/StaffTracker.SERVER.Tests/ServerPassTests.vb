@@ -12,12 +12,18 @@ Public Class ServerPassTests
     Private ReadOnly mDir As String = Path.Combine(Path.GetTempPath(), "st-server-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly mForm As frmServer
 
-    Public Sub New()
-        Dim strData As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../004_StaffTrackerWEB/src/Data/")
-        Directory.CreateDirectory(mDir)
+    Friend Shared ReadOnly ShippedData As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../004_StaffTrackerWEB/src/Data/")
+
+    ' Makes the two databases afresh in strDir from the shipped SQL.
+    Friend Shared Sub MakeDatabases(ByVal strDir As String)
+        Directory.CreateDirectory(strDir)
         For Each strDb As String In {"StaffTracker", "StaffTrackerSystem"}
-            Exec(Path.Combine(mDir, strDb & ".mdb"), File.ReadAllText(strData & strDb & ".sql"))
+            Exec(Path.Combine(strDir, strDb & ".mdb"), File.ReadAllText(ShippedData & strDb & ".sql"))
         Next
+    End Sub
+
+    Public Sub New()
+        MakeDatabases(mDir)
         ' What modMain.Main leaves when it has read the INI file and tblSystem
         WEB_DIR = mDir & "/"
         ContFN = mDir & "/StaffTracker.mdb"

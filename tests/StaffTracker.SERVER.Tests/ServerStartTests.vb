@@ -13,14 +13,10 @@ Public Class ServerStartTests
     ' The window shown on a site whose tblLocation holds a row of no staff.
     Private Shared Function Started() As ServerStartTests
         Dim strDir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName()) & "/"
-        Dim strData As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../004_StaffTrackerWEB/src/Data/")
         FileIO.FileSystem.CopyDirectory(AppDomain.CurrentDomain.BaseDirectory, strDir & "bin")
-        Directory.CreateDirectory(strDir & "Data")
-        For Each strDb As String In {"StaffTracker", "StaffTrackerSystem"}
-            ServerPassTests.Exec(strDir & "Data/" & strDb & ".mdb", File.ReadAllText(strData & strDb & ".sql"))
-        Next
+        ServerPassTests.MakeDatabases(strDir & "Data")
         ServerPassTests.Exec(strDir & "Data/StaffTracker.mdb", "INSERT INTO tblLocation (strName, strF2, strLocation) VALUES ('Nobody', 'gone', 'In')")
-        File.WriteAllText(strDir & "Data/Staff Tracker.ini", File.ReadAllText(strData & "Staff Tracker.ini.template").Replace("@WEB_DIR@", strDir))
+        File.WriteAllText(strDir & "Data/Staff Tracker.ini", File.ReadAllText(ServerPassTests.ShippedData & "Staff Tracker.ini.template").Replace("@WEB_DIR@", strDir))
         Dim ad As AppDomain = AppDomain.CreateDomain(strDir, Nothing, New AppDomainSetup With {.ApplicationBase = strDir & "bin"})
         Started = CType(ad.CreateInstanceAndUnwrap(GetType(ServerStartTests).Assembly.FullName, GetType(ServerStartTests).FullName), ServerStartTests)
         Started.Show()
