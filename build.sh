@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # Builds every part: the Win32 stand-in (gcc) and every project (dotnet SDK, net48), and puts the
-# SmartLinks library with its licence provider into the example site's bin/.
+# SmartLinks library with its licence provider into the example site's and the test pages' bin/.
 set -euo pipefail
 cd "$(dirname "$0")"
 mkdir -p stubs/Win32/lib
@@ -12,5 +12,7 @@ for p in 001_*/src/*.csproj 002_*/src/*.csproj stubs/*/*.vbproj 004_*/src/*.vbpr
   echo "== build $p"
   dotnet build "$p" -nologo -clp:ErrorsOnly -v q
 done
-mkdir -p 001_GarsaViaWebUISmartLinks/example/bin
-cp 001_GarsaViaWebUISmartLinks/src/bin/Debug/*.dll 001_GarsaViaWebUISmartLinks/example/bin/
+for site in 001_GarsaViaWebUISmartLinks/example tests/SmartLinks.Tests/pages; do
+  mkdir -p $site/bin
+  cp 001_GarsaViaWebUISmartLinks/src/bin/Debug/*.dll $site/bin/
+done

@@ -1508,6 +1508,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 					node.DataItem = link;
 
 					// Call event methods
+					OnNodeCreated(node);
 					OnNodeDataBound(node);
 
 					// When a delegate is set, children come from it instead of the element's own
@@ -1542,6 +1543,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 					child.DataItem = drv;
 
 					// Call event methods
+					OnNodeCreated(child);
 					OnNodeDataBound(child);
 
 					// Recursion is needed because a pending child can itself have pending children
@@ -1633,6 +1635,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 								childnode.DataItem = drv;
 
 								// Call event method
+								OnNodeCreated(childnode);
 								OnNodeDataBound(childnode);
 
 								// The new node's QueryID, set in OnNodeDataBound from
@@ -1651,6 +1654,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 							node.DataItem = drv;
 
 							// Call event method
+							OnNodeCreated(node);
 							OnNodeDataBound(node);
 						}
 					}
@@ -1664,6 +1668,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 						node.DataItem = drv;
 
 						// Call event method
+						OnNodeCreated(node);
 						OnNodeDataBound(node);
 					}
 				}
@@ -1677,6 +1682,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 					node.DataItem = dr;
 
 					// Call event method
+					OnNodeCreated(node);
 					OnNodeDataBound(node);
 
 					DataBind(node, GetChildrenDelegate(node.DataItem));
@@ -1706,6 +1712,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 			node.DataItem = dataObject;
 
 			// Call event methods
+			OnNodeCreated(node);
 			OnNodeDataBound(node);
 
 			// Without a delegate, objects bound from a list or single object are leaves.

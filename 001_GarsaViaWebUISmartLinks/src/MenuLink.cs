@@ -66,7 +66,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 			string onMouseOut = (OnMouseOut == null) ||
 				(OnMouseOut == String.Empty) ? "null" : "\"" + OnMouseOut + "\"";
 
-			CssStyleCollection style = ((WebControl)Origin).Style;
+			CssStyleCollection style = ((Origin as WebControl) ?? this).Style;
 
 			return new string[] {
 									onShowPopup,
@@ -80,7 +80,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 									defaultTemplateSet == null ? "null" : defaultTemplateSet.InstanceSlot.ToString(),
 									((int)EventModel).ToString(),
 									EnablePostBack ? "1" : "0",
-									EventModel == EventModel.Server ? "\"" + Page.GetPostBackClientEvent(Origin, "<%@%>").Replace("\"", "\\\"") + "\"" : "\"\"",
+									EventModel == EventModel.Server ? "\"" + Page.GetPostBackClientEvent(this, "<%@%>").Replace("\"", "\\\"") + "\"" : "\"\"",
 									style["Z-INDEX"] == null ? "\"\"" : "\"style='position: absolute; z-index: " + style["Z-INDEX"] + "; top: " + style["TOP"] +
 										"; left: " + style["LEFT"] + "'\"",
 									((int)OverlappingMode).ToString()
@@ -1276,9 +1276,9 @@ namespace GarsaVia.Web.UI.SmartLinks
 					writer.Write(InstanceExpression + ".render();");
 					writer.Write(SmartLinkUtils.EndScript);
 					// Under the server event model, a hidden field carries the selected node's
-					// QueryID under the origin's UniqueID.
+					// QueryID under this control's UniqueID, as the control that loads the post data.
 					if (EventModel == EventModel.Server && SelectedNode != null)
-						writer.Write("<input type='hidden' name='" + Origin.UniqueID + "' value='" +
+						writer.Write("<input type='hidden' name='" + UniqueID + "' value='" +
 							SelectedNode.QueryID + "'>");
 					if (EnableNOSCRIPT)
 					{

@@ -196,7 +196,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 		#region Script Registration
 
 		StringCollection renderedScripts = new StringCollection();
-		HybridDictionary scripts = new HybridDictionary();
+		OrderedDictionary scripts = new OrderedDictionary();
 
 		public void RegisterScriptBlock(string key, string code)
 		{

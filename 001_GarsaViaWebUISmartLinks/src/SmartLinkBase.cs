@@ -576,6 +576,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 			SmartLinkCore.ContentLinked += new ContentLinkedHandler(OnContentLinked);
 			SmartLinkCore.CheckPermissions += new LinkEventHandler(OnCheckPermissions);
 			SmartLinkCore.PermissionDenied += new LinkEventHandler(OnPermissionDenied);
+			SmartLinkCore.RequestProcessed += new EventHandler(OnTemplateRequestProcessed);
 		}
 
 		protected override void OnInit(EventArgs e)

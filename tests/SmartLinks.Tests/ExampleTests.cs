@@ -14,6 +14,10 @@ namespace SmartLinks.Tests
 	{
 		const string Site = "http://127.0.0.1:8081/";
 
+		/// <summary>The example's menu.xml, which the test pages bind too.</summary>
+		internal static readonly string MenuXml = Path.Combine(Path.GetDirectoryName(typeof(ExampleTests).Assembly.Location),
+			"../../../../001_GarsaViaWebUISmartLinks/example/menu.xml");
+
 		static string Get(string url)
 		{
 			using (WebClient client = new WebClient())
@@ -55,8 +59,7 @@ namespace SmartLinks.Tests
 		public void PageScriptNamesEveryItemOfTheXmlFile()
 		{
 			XmlDocument menu = new XmlDocument();
-			menu.Load(Path.Combine(Path.GetDirectoryName(typeof(ExampleTests).Assembly.Location),
-				"../../../../001_GarsaViaWebUISmartLinks/example/menu.xml"));
+			menu.Load(MenuXml);
 
 			Assert.Equal("(sllmh" + Tree(menu.DocumentElement) + ")", ScriptTree(Get("Default.aspx")));
 		}
