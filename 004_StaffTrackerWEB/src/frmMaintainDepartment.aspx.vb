@@ -133,7 +133,7 @@ Public Class wfrmMaintainDepartment
                 cmd = New OleDbCommand( _
                 "INSERT INTO tblDepartment ([strDepartmentName], [strComment])" & _
                 " VALUES (?, ?)", OleDbConnection1)
-                cmd.Parameters.Add(New OleDbParameter("@strDepartmentName", txtDepartmentName.Text))
+                cmd.Parameters.Add(New OleDbParameter("@strDepartmentName", Trim(txtDepartmentName.Text)))
                 cmd.Parameters.Add(New OleDbParameter("@strComment", txtComment.Text))
                 cmd.ExecuteNonQuery()
                 OleDbConnection1.Dispose()
@@ -154,7 +154,7 @@ Public Class wfrmMaintainDepartment
                 cmd2 = New OleDbCommand( _
                 "UPDATE tblDepartment SET [strDepartmentName]=?, [strComment]=?" & _
                 " WHERE [id] = " & Val(txtStaffID.Text), OleDbConnection1)
-                cmd2.Parameters.Add(New OleDbParameter("@strDepartmentName", txtDepartmentName.Text))
+                cmd2.Parameters.Add(New OleDbParameter("@strDepartmentName", Trim(txtDepartmentName.Text)))
                 cmd2.Parameters.Add(New OleDbParameter("@strComment", txtComment.Text))
                 cmd2.ExecuteNonQuery()
                 OleDbConnection1.Dispose()
@@ -167,6 +167,7 @@ Public Class wfrmMaintainDepartment
             End If
 
         Catch ex
+            OleDbConnection1.Close()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E80001)<p>")
             Server.Transfer("wfrmErrorMsg.aspx", False)
         End Try
@@ -194,6 +195,8 @@ Public Class wfrmMaintainDepartment
                 txtComment.Text = getDBFieldString(setClient, 2)
             Else
                 'something wrong - no record found
+                setClient.Close()
+                OleDbConnection1.Close()
                 Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E80005)<p>")
                 Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
             End If
@@ -212,6 +215,7 @@ Public Class wfrmMaintainDepartment
             OleDbConnection1.Close()
 
         Catch ex
+            OleDbConnection1.Close()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E80004)<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
         End Try
@@ -252,6 +256,7 @@ Public Class wfrmMaintainDepartment
             setClient.Close()
             OleDbConnection1.Close()
         Catch ex
+            OleDbConnection1.Close()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E20003)<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
         End Try
@@ -281,9 +286,12 @@ Public Class wfrmMaintainDepartment
         OleDbConnection1.ConnectionString = gfGetDBConnectionString(gstrDatabaseName)
         OleDbConnection1.Open()
 
-        cmd = New OleDbCommand("DELETE * FROM tblDepartment WHERE [id] = " & Val(Trim(txtStaffID.Text)), OleDbConnection1)
-        cmd.ExecuteNonQuery()
-        OleDbConnection1.Close()
+        Try
+            cmd = New OleDbCommand("DELETE * FROM tblDepartment WHERE [id] = " & Val(Trim(txtStaffID.Text)), OleDbConnection1)
+            cmd.ExecuteNonQuery()
+        Finally
+            OleDbConnection1.Close()
+        End Try
 
         Session("otherpopup") = "true"
         Session("otherxwidth") = 610

@@ -117,6 +117,7 @@ Public Class wfrmViewAuditLog
             Me.OleDbConnection1.Close()
 
         Catch DBErr As OleDb.OleDbException
+            Me.OleDbConnection1.Close()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E150001).<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
         End Try
@@ -265,6 +266,8 @@ Public Class wfrmViewAuditLog
             oExportConn.Close()
 
         Catch Except As Exception
+            sw.Close()
+            oExportConn.Close()
             Me.lblExport.Visible = True
             Me.lblExport.Text = "Export error (" & Except.Message & ")"
             Exit Sub

@@ -61,6 +61,7 @@ Public Class wfrmExit
                     rstRecordSet.Close()
                     nowconnection.Close()
                 Catch nowerror As OleDb.OleDbException
+                    nowconnection.Close()
                 End Try
 
                 msReadSettings(Session("username"))
@@ -354,6 +355,7 @@ Public Class wfrmExit
 
             Catch nowerror
 
+                OleDbConnection1.Close()
                 Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E30002a).<p>")
                 Server.Transfer("wfrmErrorMsg.aspx", False)
                 Exit Sub
@@ -405,6 +407,7 @@ Public Class wfrmExit
 
             Catch nowerror
 
+                OleDbConnection1.Close()
                 Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E30002b).<p>")
                 Server.Transfer("wfrmErrorMsg.aspx", False)
                 Exit Sub
@@ -573,6 +576,7 @@ Public Class wfrmExit
             nowds.Close()
             OleDbConnection2.Close()
         Catch nowerror
+            OleDbConnection2.Close()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E30003).<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
         End Try
@@ -581,7 +585,7 @@ Public Class wfrmExit
 
     ''' <summary>
     ''' Adds an audit row only when gbolAuditUsers is set. It uses the caller's open connection and
-    ''' does not close it. Any error sends the user to the warning page.
+    ''' closes it only on an error, which sends the user to the warning page.
     ''' </summary>
     Private Sub msUpdateAudit(ByVal strOpt As String, ByVal strBy As String, ByVal strUsersName As String, ByVal bolUpdateStatus As Boolean, ByVal OleConn As OleDb.OleDbConnection)
         Dim cmd As OleDb.OleDbCommand
@@ -596,6 +600,7 @@ Public Class wfrmExit
         End If
         Exit Sub
 Aud_Err:
+        OleConn.Close()
         Session.Add("txtWarn", gstrSystem & " was unable to update the 'tblAudit' table (E30005).<p>")
         Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
     End Sub
@@ -665,6 +670,7 @@ Aud_Err:
             End If
             nowcon.Close()
         Catch nowerror
+            nowcon.Close()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E30006).<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
         End Try

@@ -37,11 +37,11 @@ Public Class wfrmForceLogout
     End Sub
 
     Private Sub btnProceed_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnProceed.Click
+        Dim OleConn1, OleConn2 As New OleDbConnection
+        Dim OleConn3 As New OleDbConnection
         Try
-            Dim OleConn1, OleConn2 As New OleDbConnection
             Dim OleDRead1, OleDRead2 As OleDbDataReader
             Dim OleDComm1 As OleDbCommand
-            Dim OleConn3 As New OleDbConnection
             Dim OleDComm2 As OleDbCommand
 
             Main()
@@ -87,6 +87,9 @@ Public Class wfrmForceLogout
             OleConn1.Dispose()
             btnProceed.Enabled = False
         Catch ex As Exception
+            OleConn3.Close()
+            OleConn2.Close()
+            OleConn1.Close()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E140001).<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
         End Try

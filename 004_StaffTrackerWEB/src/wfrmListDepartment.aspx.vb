@@ -82,6 +82,7 @@ Public Class wfrmListDepartment
         ' Fill appends to rows already held, so the clear keeps the grid to one copy of each.
         DataSet1.Clear()
         OleDbDataAdapter1.Fill(DataSet1)
+        OleDbConnection1.Close()
 
         DataGrid.DataSource = DataSet1
         DataGrid.DataBind()

@@ -81,6 +81,7 @@ Public Class wfrmListOtherStatus
         ' Fill appends to any rows held, so the clear prevents duplicates.
         DataSet1.Clear()
         OleDbDataAdapter1.Fill(DataSet1)
+        OleDbConnection1.Close()
 
         DataGrid.DataSource = DataSet1
         DataGrid.DataBind()

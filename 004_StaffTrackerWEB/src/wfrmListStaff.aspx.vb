@@ -78,6 +78,7 @@ Public Class wfrmListStaff
         ' Fill adds to rows already held, so clearing keeps one copy of each row.
         DataSet1.Clear()
         OleDbDataAdapter1.Fill(DataSet1)
+        OleDbConnection1.Close()
 
         DataGrid.DataSource = DataSet1
         DataGrid.DataBind()

@@ -141,7 +141,7 @@ Public Class wfrmMaintainOtherStatus
                     ' OLE DB parameters are matched by position, not by name, so they must be
                     ' added in the same order as the ? marks.
                     Dim cmdAmendRecord As New OleDbCommand("UPDATE tblOther SET [strOtherName]=? WHERE [lngId] = ?", OleDbConnection1)
-                    cmdAmendRecord.Parameters.AddWithValue("@strOtherName", Me.txtStatusName.Text)
+                    cmdAmendRecord.Parameters.AddWithValue("@strOtherName", Me.txtStatusName.Text.Trim)
                     cmdAmendRecord.Parameters.AddWithValue("@lngId", Me.txtStaffID.Text)
                     cmdAmendRecord.ExecuteNonQuery()
                     Me.OleDbConnection1.Dispose()
@@ -153,6 +153,7 @@ Public Class wfrmMaintainOtherStatus
                 End If
             Catch axError As System.Data.OleDb.OleDbException
                 'Flick out an error message
+                OleDbConnection1.Close()
                 Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E130001).<p>")
                 Server.Transfer("wfrmErrorMsg.aspx", False)
                 Exit Sub
@@ -179,6 +180,8 @@ Public Class wfrmMaintainOtherStatus
                 txtStatusName.Text = getDBFieldString(dtrgeneric, 1).Trim
             Else
                 'Flick out an error message, as this record doesn't exist
+                dtrgeneric.Close()
+                OleDbConnection1.Close()
                 Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E130005).<p>")
                 Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
             End If
@@ -189,6 +192,7 @@ Public Class wfrmMaintainOtherStatus
             OleDbConnection1.Close()
         Catch axError As OleDbException
             'Flick out an error message
+            OleDbConnection1.Close()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E130004).<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
             Exit Sub
@@ -226,6 +230,7 @@ Public Class wfrmMaintainOtherStatus
             OleDbConnection1.Close()
         Catch axError As OleDbException
             'Flick out an error message
+            OleDbConnection1.Close()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E130003).<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
             Exit Function
@@ -253,10 +258,13 @@ Public Class wfrmMaintainOtherStatus
         OleDbConnection1.Close()
         OleDbConnection1.ConnectionString = WEB.modMain.gfGetDBConnectionString(WEB.modmain.gstrDatabaseName)
         OleDbConnection1.Open()
-        Dim cmdAmendRecord As New OleDbCommand("DELETE * FROM tblOther WHERE [lngId] = ?", OleDbConnection1)
-        cmdAmendRecord.Parameters.AddWithValue("@lngId", Trim(Me.txtStaffID.Text))
-        cmdAmendRecord.ExecuteNonQuery()
-        OleDbConnection1.Close()
+        Try
+            Dim cmdAmendRecord As New OleDbCommand("DELETE * FROM tblOther WHERE [lngId] = ?", OleDbConnection1)
+            cmdAmendRecord.Parameters.AddWithValue("@lngId", Trim(Me.txtStaffID.Text))
+            cmdAmendRecord.ExecuteNonQuery()
+        Finally
+            OleDbConnection1.Close()
+        End Try
         Session("otherpopup") = "true"
         Session("otherxwidth") = 610
         Session("otherxheight") = 430

@@ -60,6 +60,7 @@ Public Class wfrmNotifyWhenIn
             OleDbDataAdapter1.SelectCommand.Parameters.AddWithValue("?", CStr(Session("username")))
             DataSet1.Clear()
             OleDbDataAdapter1.Fill(DataSet1)
+            OleDbConnection1.Close()
 
             'bind staff names to form
             DataGrid.DataSource = DataSet1

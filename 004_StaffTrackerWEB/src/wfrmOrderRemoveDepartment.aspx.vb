@@ -155,6 +155,7 @@ Public Class wfrmOrderRemoveDepartment
             OleDbConnection1.Close()
 
         Catch E1 As OleDbException
+            OleDbConnection1.Close()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E90002).<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False) : Exit Sub
 

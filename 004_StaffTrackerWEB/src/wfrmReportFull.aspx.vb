@@ -108,6 +108,7 @@ Public Class wfrmReportFull
             OleDbConnection1.Close()
 
         Catch e As System.Data.OleDb.OleDbException
+            OleDbConnection1.Close()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E170001)<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
         End Try
@@ -537,6 +538,7 @@ printsummary:
             OleDbConnection2.Dispose()
 
         Catch ex As System.Data.OleDb.OleDbException
+            OleDbConnection2.Close()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E170002)<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
         End Try

@@ -94,6 +94,9 @@ Public Class wfrmReportSnapshot
 
         Catch Excep As System.Data.OleDb.OleDbException
             cnTemp = Excep
+            cnSnapsot.Dispose()
+            Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E180001)<p>")
+            Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
         End Try
 
     End Sub

@@ -77,6 +77,7 @@ Public Class wfrmSendMessage
             Me.OleDbConnection1.Close()
 
         Catch DBErr As OleDb.OleDbException
+            Me.OleDbConnection1.Close()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E60001).<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
         End Try
@@ -120,6 +121,7 @@ Public Class wfrmSendMessage
             Me.OleDbConnection1.Close()
 
         Catch DBErr As OleDb.OleDbException
+            Me.OleDbConnection1.Close()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E60002).<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
         End Try
