@@ -150,6 +150,8 @@ Public Class mwfrmSplash
             gstrErrorMsg = "Database connection error (STGPRS0001)"
             ActiveForm = frmUnableToStart
             Exit Sub
+        Finally
+            connUsers.Close()
         End Try
 
         If blnLoginOK = False Then
@@ -226,6 +228,8 @@ Public Class mwfrmSplash
             gstrErrorMsg = "Database connection error (STGPRS0003)"
             ActiveForm = frmUnableToStart
             Exit Sub
+        Finally
+            connCheckStatus.Close()
         End Try
 
 
@@ -269,6 +273,8 @@ Public Class mwfrmSplash
             gstrErrorMsg = "Database connection error (STGPRS0004)"
             ActiveForm = frmUnableToStart
             Exit Sub
+        Finally
+            connStatus.Close()
         End Try
 
         If ViewState("NewStatus") <> "" Then
@@ -334,6 +340,8 @@ Public Class mwfrmSplash
             gstrErrorMsg = "Unable to update status (STGPRS0006)"
             ActiveForm = frmUnableToStart
             Exit Sub
+        Finally
+            connUpdateLoc.Dispose()
         End Try
     End Sub
 
@@ -375,6 +383,8 @@ Public Class mwfrmSplash
             ActiveForm = frmUnableToStart
             msGetUserList = -1
             Exit Function
+        Finally
+            connUsers.Close()
         End Try
 
 

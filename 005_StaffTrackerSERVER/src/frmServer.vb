@@ -345,15 +345,16 @@ GetDateFromStr_Err:
     End Function
 
     ''' <summary>
-    ''' Stamps starting "yyyy/" come back as their first 10 characters. Unrecognised or failing
-    ''' input gets a fixed old date, so such rows look many hours and days old.
+    ''' Stamps starting "yyyy/" come back as their first 10 characters, and stamps starting
+    ''' "dd/MM/yyyy" as that date in yyyy/MM/dd order. Unrecognised or failing input gets a
+    ''' fixed old date, so such rows look many hours and days old.
     ''' </summary>
     Public Function gfGetDateFromStr(ByVal inDate As String) As String
 80:     On Error GoTo GetDateFromStr_Err
 90:     If Mid(inDate, 5, 1) = "/" Then
 100:        gfGetDateFromStr = VB.Left(inDate, 10)
 110:    ElseIf Mid(inDate, 3, 1) = "/" Then
-130:        gfGetDateFromStr = Mid(inDate, 9, 2) & "/" & Mid(inDate, 6, 2) & "/" & Mid(inDate, 1, 4)
+130:        gfGetDateFromStr = Mid(inDate, 7, 4) & "/" & Mid(inDate, 4, 2) & "/" & Mid(inDate, 1, 2)
 140:    Else
 150:        gfGetDateFromStr = "01/01/2000"
 160:    End If

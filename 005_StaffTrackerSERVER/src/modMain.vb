@@ -15,6 +15,7 @@ Module modMain
     Public Declare Auto Function LogonUser Lib "advapi32.dll" (ByVal lpszUsername As String, _
                  ByVal lpszDomain As String, ByVal lpszPassword As String, _
          ByVal dwLogonType As Integer, ByVal dwLogonProvider As Integer, ByRef phToken As Integer) As Boolean
+    Public Declare Function CloseHandle Lib "kernel32" (ByVal hObject As IntPtr) As Boolean
 
     Public gstrDomain As String                 ' Domain
     Public gstrEmail As String                  ' Email Address to send e-mail from in the MAIL FROM: field
@@ -313,6 +314,8 @@ ErrHandler:
         Catch ex As OleDbException
             gstrErrorMsg = "Unable to read the Registration details. " _
                 & "Staff Tracker.WEB is unable to continue."
+        Finally
+            cnRego.Dispose()
         End Try
     End Function
 
@@ -413,6 +416,8 @@ ErrHandler:
             Catch ex As OleDbException
                 gstrErrorMsg = "Unable to open Master Database. " _
                     & "Staff Tracker.WEB is unable to continue."
+            Finally
+                cnContact.Dispose()
             End Try
         End If
     End Function
@@ -481,7 +486,7 @@ ErrHandler:
                 cnSystem.Dispose()
 
                 ' Upgrade the databases by one version and check again
-                If Not mfAttemptDBUpgrade(CStr(dblVersion)) Then
+                If Not mfAttemptDBUpgrade(dblVersion.ToString(System.Globalization.CultureInfo.InvariantCulture)) Then
                     mfCheckSysDbVersion = False
                     Exit Function
                 End If
@@ -490,6 +495,8 @@ ErrHandler:
             cnSystem.Dispose()        ' Implies .Close
 
         Catch ex As OleDbException
+        Finally
+            cnSystem.Dispose()
         End Try
     End Function
 
@@ -555,6 +562,12 @@ ErrHandler:
             cnContact.Dispose()
 
         Catch ex As OleDbException
+            gstrErrorMsg = "Unable to upgrade the databases from version " & strOldVersion & ". " _
+                & "The error was '" & ex.Message & "'. " _
+                & "Staff Tracker.WEB is unable to continue."
+        Finally
+            cnSystem.Dispose()
+            cnContact.Dispose()
         End Try
     End Function
 
@@ -809,6 +822,8 @@ ErrInitialise:
             idOriginal = System.Security.Principal.WindowsIdentity.GetCurrent()
             ptrToken = New IntPtr(intToken)
             idImpersonate = New System.Security.Principal.WindowsIdentity(ptrToken)
+            ' The identity holds its own copy of the token, so the logon token can be closed
+            CloseHandle(ptrToken)
             ctxImpersonation = idImpersonate.Impersonate()
             idCurrent = System.Security.Principal.WindowsIdentity.GetCurrent()
 

@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.IO
 Imports StaffTracker.WEB
 Imports Xunit
@@ -59,8 +60,13 @@ Public Class MainTests
         Assert.StartsWith(String.Format(strMessage, mstrWebDir), modMain.gstrErrorMsg)
     End Sub
 
-    <Fact>
-    Public Sub Main_DatabasesAt227_UpgradesBothTo229()
+    ' The upgrade is the same where the culture writes decimals with a comma (de-DE).
+    <Theory>
+    <InlineData("en-US")>
+    <InlineData("de-DE")>
+    Public Sub Main_DatabasesAt227_UpgradesBothTo229(ByVal strCulture As String)
+        Dim ciOld As CultureInfo = CultureInfo.CurrentCulture
+
         Sqlite(mstrWebDir & "Data/StaffTrackerSystem.mdb",
             "ALTER TABLE tblSystem DROP COLUMN strBaseTimeZone; UPDATE tblSystem SET dblDataBaseVersion = 2.27;")
         Sqlite(mstrWebDir & "Data/StaffTracker.mdb",
@@ -69,7 +75,12 @@ Public Class MainTests
             "ALTER TABLE tblMessage DROP COLUMN bolUrgent; CREATE UNIQUE INDEX strName ON tblLocation (strName); " &
             "UPDATE tblSystem SET dblDatabaseVersion = 2.27;")
 
-        Assert.True(modMain.Main(), modMain.gstrErrorMsg)
+        CultureInfo.CurrentCulture = New CultureInfo(strCulture)
+        Try
+            Assert.True(modMain.Main(), modMain.gstrErrorMsg)
+        Finally
+            CultureInfo.CurrentCulture = ciOld
+        End Try
 
         Assert.Equal("2.29|", Sqlite(mstrWebDir & "Data/StaffTrackerSystem.mdb", "SELECT dblDataBaseVersion, strBaseTimeZone FROM tblSystem;"))
         Assert.Equal("2.29|0", Sqlite(mstrWebDir & "Data/StaffTracker.mdb",
@@ -83,6 +94,17 @@ Public Class MainTests
 
         Assert.False(modMain.Main())
         Assert.StartsWith("The System Database has not been upgraded to version 2.2.9", modMain.gstrErrorMsg)
+    End Sub
+
+    <Fact>
+    Public Sub Main_AnUpgradeStepFails_KeepsItsError()
+        ' The 2.28 step adds tblMessage columns that the shipped database already has
+        Sqlite(mstrWebDir & "Data/StaffTrackerSystem.mdb", "UPDATE tblSystem SET dblDataBaseVersion = 2.28;")
+        Sqlite(mstrWebDir & "Data/StaffTracker.mdb", "UPDATE tblSystem SET dblDatabaseVersion = 2.28;")
+
+        Assert.False(modMain.Main())
+        Assert.StartsWith("Unable to upgrade the databases from version 2.28. The error was '", modMain.gstrErrorMsg)
+        Assert.Contains("strCompany", modMain.gstrErrorMsg)
     End Sub
 
 End Class
