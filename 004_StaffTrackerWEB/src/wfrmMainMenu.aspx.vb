@@ -92,9 +92,9 @@ Public Class wfrmMainMenu
 			cboBox.Items.Add("Unknown")
 			cboBox.Enabled = False
 
+			Dim conStatus As New OleDbConnection
 			Try
 				Dim rsStatus As OleDbDataReader
-				Dim conStatus As New OleDbConnection
 				Dim comStatus As New OleDbCommand
 
 				conStatus.ConnectionString = gfGetDBConnectionString(gstrDatabaseName)
@@ -112,6 +112,7 @@ Public Class wfrmMainMenu
 				rsStatus.Close()
 				conStatus.Close()
 			Catch exConStatus As OleDbException
+				conStatus.Close()
 			End Try
 
 			msUpdateStatusTitle()
@@ -418,8 +419,8 @@ Public Class wfrmMainMenu
 
 	Private Sub txtDueBack_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtDueBack.SelectedIndexChanged
 		If txtDueBack.Items(txtDueBack.SelectedIndex).Text <> "" And txtDueBack.Items(txtDueBack.SelectedIndex).Text <> "Other" Then
-			' This compares the chosen slot with the server clock, without TIMEZONE_DIF.
-			If (TimeValue(Format(Now, "yyyy/MM/dd HH:mm:ss")) > TimeValue(txtDueBack.Items(txtDueBack.SelectedIndex).Text)) Then
+			' This compares the chosen slot with the user's clock, the server's plus TIMEZONE_DIF.
+			If (TimeValue(Format(Now.AddMinutes(Session("TIMEZONE_DIF")), "yyyy/MM/dd HH:mm:ss")) > TimeValue(txtDueBack.Items(txtDueBack.SelectedIndex).Text)) Then
 				Beep()
 				' The selection must be set to the blank entry first, because intGuessDueBack only
 				' guesses when the selected value is empty. Otherwise it would return the past
@@ -499,7 +500,7 @@ Public Class wfrmMainMenu
 				If Len1 < 94 Then
 					If ViewState("gbolStaffTracker_OtherDepartments(" & i & ")") <> "" Then
 						row(0) = "True"
-						If Len1 + Len(row(1)) + 2 <= 94 Then
+						If Len1 + Len(ViewState("gbolStaffTracker_OtherDepartments(" & i & ")")) + 2 <= 94 Then
 							row(1) = ViewState("gbolStaffTracker_OtherDepartments(" & i & ")")
 						Else
 							Len3 = 94 - Len1 - 2
@@ -586,10 +587,10 @@ Public Class wfrmMainMenu
 
 					Response.Write("<script language=""javascript"">" & vbCrLf & _
 						"<!--" & vbCrLf & _
-						"window.setInterval(""nf()"", 1000);" & vbCrLf & _
+						"var nfi = window.setInterval(""nf()"", 1000);" & vbCrLf & _
 						"function nf() {" & vbCrLf & _
 						"alert('The following people are now in: " & mfScriptString(strTemp) & "');" & vbCrLf & _
-						"window.clearinterval(nf);" & vbCrLf & _
+						"window.clearInterval(nfi);" & vbCrLf & _
 						"}" & vbCrLf & _
 						"//-->" & vbCrLf & _
 						"</script>")
@@ -655,7 +656,8 @@ Public Class wfrmMainMenu
 						End If
 
 						If ViewState("gbolStaffTracker_DefaultTimeDisplay") = "0" Then
-							txtDueBack.SelectedValue = Format(TimeValue(strTempDueBack), "hh") & ":" & Format(TimeValue(strTempDueBack), "mm") & " " & Right$(TimeValue(strTempDueBack), 2)
+							' The list writes the hour after midnight as 00, where "hh" gives 12.
+							txtDueBack.SelectedValue = IIf(TimeValue(strTempDueBack).Hour = 0, "00", Format(TimeValue(strTempDueBack), "hh")) & ":" & Format(TimeValue(strTempDueBack), "mm") & " " & Right$(TimeValue(strTempDueBack), 2)
 						Else
 							txtDueBack.SelectedValue = Format(TimeValue(strTempDueBack), "HH") & ":" & Format(TimeValue(strTempDueBack), "mm")
 						End If
@@ -679,7 +681,11 @@ Public Class wfrmMainMenu
 						Case "Meeting" : optButton2.Checked = True
 						Case "Do Not Disturb" : optButton3.Checked = True
 						Case "Gone for Day" : optButton4.Checked = True
-						Case Else : optButton5.Checked = True : cboBox.Enabled = True : cboBox.SelectedValue = strTempState
+						Case Else : optButton5.Checked = True : cboBox.Enabled = True
+							' A state the list lacks, such as Logged Out after a forced log-out, is added
+							' so that it can be selected.
+							If cboBox.Items.FindByValue(strTempState) Is Nothing Then cboBox.Items.Add(strTempState)
+							cboBox.SelectedValue = strTempState
 					End Select
 				End If
 			End If
@@ -688,6 +694,8 @@ Public Class wfrmMainMenu
 			OleDbConnection1.Dispose()
 
 		Catch exDBError As OleDbException
+			OleDbConnection1.Close()
+			OleDbConnection2.Close()
 			Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E20001).<p>")
 			Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
 		End Try
@@ -858,6 +866,8 @@ Public Class wfrmMainMenu
 		Catch exUpdate3 As OleDbException
 			Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E20002).<p>")
 			Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
+		Finally
+			OleDbConnection1.Dispose()
 		End Try
 	End Sub
 
@@ -959,8 +969,9 @@ Public Class wfrmMainMenu
 	''' <summary>
 	''' Returns the index of the first quarter-hour slot after the current local time, plus one more
 	''' slot. Slot index is hour * 4 + quarter, as built in Page_Load. Worked numbers: at 10:20 the
-	''' index is 40 + 2 + 1 = 43, which is 10:45. At 10:00 it is 40 + 0 + 1 = 41, which is 10:15. If
-	''' a value is already selected, its index is kept.
+	''' index is 40 + 2 + 1 = 43, which is 10:45. At 10:00 it is 40 + 0 + 1 = 41, which is 10:15. Past
+	''' the last slot it wraps to the first: at 23:40 it is 96, which is 0, 00:00. If a value is
+	''' already selected, its index is kept.
 	''' </summary>
 	Private Function intGuessDueBack() As Integer
 		If Me.txtDueBack.SelectedValue = "" Then
@@ -982,7 +993,7 @@ Public Class wfrmMainMenu
 				ElseIf intMinutes > 0 Then
 					intRetVal += 1
 				End If
-				intGuessDueBack = intRetVal + 1
+				intGuessDueBack = (intRetVal + 1) Mod (Me.txtDueBack.Items.Count - 2)
 			End If
 
 		Else

@@ -242,6 +242,8 @@ Public Class wfrmViewGrid
         Catch oleexp As OleDbException
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E160001).<p>")
             msExitWithError()
+        Finally
+            OleDbConnection1.Dispose()
         End Try
     End Sub
 

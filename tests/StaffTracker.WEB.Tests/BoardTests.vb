@@ -124,6 +124,65 @@ Public Class BoardTests
                        End Sub)
     End Sub
 
+    ' A due-back picked from the list is checked against the user's clock, not the server's: with
+    ' the user's clock 90 minutes off the server's (never across midnight), a slot ahead of the
+    ' user's time stays chosen and one behind it is replaced by a guess.
+    <Fact>
+    Public Sub DueBack_PickedOnTheUsersClock_PastSlotReplaced()
+        WebSite.Hosted(Sub(a)
+                           Dim dteUser As Date = Now.AddMinutes(If(Now.Hour < 12, 90, -90))
+                           Dim site As WebSite = Board(New WebSite(True).LogIn("admin", "admin"), Format(dteUser, "HH:mm"))
+                           Dim strSlots() As String = Regex.Matches(Regex.Match(site.Html, "<select[^>]*txtDueBack[\s\S]*?</select>").Value, "<option[^>]*>([^<]*)</option>").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToArray()
+                           Dim strAhead As String = strSlots(dteUser.AddMinutes(45).Hour * 4 + dteUser.AddMinutes(45).Minute \ 15)
+                           Dim strBehind As String = strSlots(dteUser.AddMinutes(-30).Hour * 4 + dteUser.AddMinutes(-30).Minute \ 15)
+                           site.Choose("optButton1")
+
+                           site.Fill("txtDueBack", strAhead).PostBack("txtDueBack")
+                           Assert.Equal(strAhead, site.Field("txtDueBack"))
+                           site.Fill("txtDueBack", strBehind).PostBack("txtDueBack")
+                           Assert.NotEqual(strBehind, site.Field("txtDueBack"))
+                       End Sub)
+    End Sub
+
+    ' A colleague asked for in "Notify when in" is announced once: the alert's timer is cleared.
+    <Fact>
+    Public Sub NotifyWhenIn_AlertShownOnce()
+        WebSite.Hosted(Sub(a)
+                           Dim site As WebSite = Board(New WebSite(True).LogIn("admin", "admin"))
+                           WebSite.Sql("StaffTracker.mdb", "UPDATE tblLocation SET strLocation = 'In' WHERE strF2 = 'bsmith'")
+                           WebSite.OnPage = Sub(p) p.Session("notify_bsmith") = True
+
+                           site.PostBack("")
+                           Assert.Matches("var (\w+) = window\.setInterval\(""nf\(\)"", 1000\);[\s\S]*alert\('The following people are now in: Bob Smith'\);\s*window\.clearInterval\(\1\);", site.Html)
+                       End Sub)
+    End Sub
+
+    ' A stored Logged Out (a forced log-out, or the user's own from another window) is shown as it
+    ' is when the board refreshes.
+    <Fact>
+    Public Sub LoggedOutElsewhere_BoardRefreshShowsIt()
+        WebSite.Hosted(Sub(a)
+                           Dim site As WebSite = Board(New WebSite(True).LogIn("admin", "admin"))
+                           WebSite.Sql("StaffTracker.mdb", "UPDATE tblLocation SET strLocation = 'Logged Out' WHERE strF2 = 'admin'")
+
+                           site.PostBack("")
+                           Assert.Equal(200, site.Status)
+                           Assert.Equal("Logged Out", site.Field("cboBox"))
+                       End Sub)
+    End Sub
+
+    ' A stored due-back in the hour after midnight, which the 12-hour list shows as 00, is
+    ' selected when the board reloads the user's row.
+    <Fact>
+    Public Sub DueBack_AfterMidnight_ReloadedIntoTheList()
+        WebSite.Hosted(Sub(a)
+                           Dim site As WebSite = Board(New WebSite(True).LogIn("admin", "admin"), Format(Now, "HH:mm"))
+                           WebSite.Sql("StaffTracker.mdb", "UPDATE tblLocation SET strLocation = 'Out', strDueBack = '00:30 AM' WHERE strF2 = 'admin'")
+                           site.PostBack("")
+                           Assert.Equal("00:30 AM", site.Field("txtDueBack"))
+                       End Sub)
+    End Sub
+
     ' The board refreshes itself at the interval of the user's RefreshRate setting (3: 5 minutes).
     <Fact>
     Public Sub AutoRefresh_FollowsTheRefreshRateSetting()
