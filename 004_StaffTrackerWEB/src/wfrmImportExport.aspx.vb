@@ -126,6 +126,8 @@ Public Class wfrmImportExport
                 cnDatabase.Close()
                 cnDatabase.Dispose()
             Catch ex As Exception
+                oWrite.Close()
+                cnDatabase.Dispose()
                 Me.lblWarn.Visible = True
                 Me.lblWarn.Text = "Export error (" & ex.Message & ")"
                 Exit Sub
@@ -139,7 +141,7 @@ Public Class wfrmImportExport
 
     Private Sub btnImport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnImport.Click
         Dim boFileWarn As Boolean = False
-        Dim strFilename As String = Me.txtImportFileName.Text.Trim
+        Dim strFilename As String = Me.lblExportDir.Text & Me.txtImportFileName.Text.Trim
         Dim intNumRecsImp As Integer = 0
 
         Me.lblWarn.Visible = False
@@ -147,7 +149,9 @@ Public Class wfrmImportExport
 
         Try
             gfImpersonate(False, "", "", "")
-            If strFilename = "" Then
+            If Me.txtImportFileName.Text.Trim = "" Then
+                boFileWarn = True
+            ElseIf Not IsPathInFolder(strFilename, WEB_DIR & "Data\") Then
                 boFileWarn = True
             Else
                 Dim attr As IO.FileAttributes = IO.File.GetAttributes(strFilename)
@@ -200,6 +204,11 @@ Public Class wfrmImportExport
                 Dim cmdDBInsertCommand As OleDb.OleDbCommand
                 strRecord = oRead.ReadLine()
                 While Not IsNothing(strRecord)
+                    ' a blank line, or one with fewer than the six fields, is passed over
+                    If UBound(Split(strRecord, ",")) < 5 Then
+                        strRecord = oRead.ReadLine()
+                        Continue While
+                    End If
                     intClosePos = 0
                     intOpenPos = 1
                     intClosePos = intClosePos + InStr(Mid(strRecord, intClosePos + 1), ",")
@@ -285,6 +294,9 @@ Public Class wfrmImportExport
                 cnDatabaseContFN.Close()
                 cnDatabaseContFN.Dispose()
             Catch ex As Exception
+                oRead.Close()
+                cnDatabase.Dispose()
+                cnDatabaseContFN.Dispose()
                 Me.lblWarn.Visible = True
                 Me.lblWarn.Text = "Import error (" & ex.Message & ")"
                 Exit Sub

@@ -76,6 +76,14 @@ Public Class wfrmMaintainDatabaseLink
         'new to save the .ini to use
         Dim strNewINILocation As String
 
+        'before log-in a link is saved only while the configuration keeps the log-in from starting (as login.aspx starts)
+        If Session("username") = "" Then
+            WEB_DIR = Request.ServerVariables("APPL_PHYSICAL_PATH")
+            If Main() Then
+                Server.Transfer("wfrmLoadLogin.aspx")
+            End If
+        End If
+
         strNewINILocation = File1.Value
         If strNewINILocation = "" Then
             lblText2.Text = "You have not chosen to link to an existing Staff Tracker installation. Press Browse to locate the Staff Tracker.ini file."

@@ -144,7 +144,8 @@ Public Class wfrmMaintainStaff
                 ' used to validate for login use
                 Session("staffeditid") = Trim(txtFirstName.Text) & " " & Trim(txtLastName.Text)
                 txtPhone.Text = getDBFieldString(starsDataRead, 14)
-                lblPassword.Text = getDBFieldString(starsDataRead, 2)
+                ' the stored password stays on the server: it is put in the session, not in the page
+                Session("staffpassword" & txtStaffID.Text) = getDBFieldString(starsDataRead, 2)
                 txtPassword.Text = "****************"
                 lblCreated.Text = getDBFieldDate(starsDataRead, 20)
                 lblModified.Text = getDBFieldDate(starsDataRead, 21)
@@ -159,10 +160,14 @@ Public Class wfrmMaintainStaff
                 chkModifyOthers.Checked = getDBFieldBool(starsDataRead, 22)
             Else
                 Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E40005).<p>")
+                starsDataRead.Close()
+                OleDbConnection1.Close()
                 Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
             End If
             starsDataRead.Close()
             OleDbConnection1.Close()
+        Catch ex As System.Threading.ThreadAbortException
+            ' Server.Transfer ends the request with this exception: it is no error
         Catch ex As Exception
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E40004).<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
@@ -221,6 +226,8 @@ Public Class wfrmMaintainStaff
 
                     If txtPassword.Text.Trim <> "****************" Then ' user has entered a new password
                         lblPassword.Text = txtPassword.Text.Trim
+                    Else ' the password shown masked is kept as stored
+                        lblPassword.Text = Session("staffpassword" & txtStaffID.Text)
                     End If
                     If chkPasswordForWeb.Checked = True Then
                         strSecurity = "1"
@@ -317,6 +324,8 @@ Public Class wfrmMaintainStaff
                                 Server.Transfer("wfrmLoadOther.aspx", False)
                             End If
                         End If
+                    Catch ex As System.Threading.ThreadAbortException
+                        ' Server.Transfer ends the request with this exception: it is no error
                     Catch ex As Exception
                         Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E40001).<p>")
                         Server.Transfer("wfrmErrorMsg.aspx", False)
@@ -345,8 +354,8 @@ Public Class wfrmMaintainStaff
     Private Sub btnConfirmDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConfirmDelete.Click
         OleDbConnection1.ConnectionString = gfGetDBConnectionString(ContFN)
         OleDbConnection1.Open()
-        Dim cmdDeleteData0 As New OleDbCommand("DELETE * FROM tblLocation WHERE strName=?", OleDbConnection1)
-        cmdDeleteData0.Parameters.Add(New OleDbParameter("@Name", Trim(txtFirstName.Text) & " " & Trim(txtLastName.Text)))
+        Dim cmdDeleteData0 As New OleDbCommand("DELETE * FROM tblLocation WHERE strF2=?", OleDbConnection1)
+        cmdDeleteData0.Parameters.Add(New OleDbParameter("@F2", Trim(txtStaffID.Text)))
         cmdDeleteData0.ExecuteNonQuery()
         OleDbConnection1.Close()
 

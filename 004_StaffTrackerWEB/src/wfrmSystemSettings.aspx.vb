@@ -200,6 +200,8 @@ Public Class wfrmSystemSettings
         Catch errObj
 
             bolErrorOccurred = True
+        Finally
+            conUsers.Dispose()
         End Try
 
         If bolErrorOccurred Then
@@ -235,6 +237,8 @@ Public Class wfrmSystemSettings
         Catch errObj
 
             bolErrorOccurred = True
+        Finally
+            tmpConnection.Dispose()
         End Try
 
         If bolErrorOccurred Then

@@ -32,6 +32,9 @@ Public Class wfrmUserSettings
                 Label11.Style.Add("TEXT-ALIGN", "center")
 
                 ' Settings must be read before msLoadPage, which takes every value from ViewState.
+                ' The page tracks its ViewState only after Init: tracked now, the values read here
+                ' are kept for msWriteSettings on the postback.
+                TrackViewState()
                 msReadSettings(CType(Session("username"), String))
                 msLoadPage()
             End If

@@ -39,6 +39,8 @@ Public Class SettingsPagesTests
     Public Sub UserSettings_SaveAndReload()
         WebSite.Hosted(Sub(a)
                            Dim site As WebSite = New WebSite(True).LogIn("bsmith", "")
+                           modMain.gIniWrite("User Settings - bsmith", "GridSize", "Large")
+                           modMain.gIniWrite("User Settings - bsmith", "ViewPhoneExt", "Yes")
                            Try
                                site.Open("wfrmMaintainUserSettings.aspx")
                                site.Fill("ddlExitStatus", "Gone for Day").Fill("ddlSortColumn", "5").Fill("rblMenuBar", "menubar=yes")
@@ -46,13 +48,13 @@ Public Class SettingsPagesTests
                                site.Click("btnUpdate")
                                Assert.Equal(200, site.Status)
 
-                               Assert.Equal({"Gone for Day", "5", "menubar=yes", "(GMT +10:00) Hobart", "Sales"}, _
-                                   {Ini("User Settings - bsmith", "DefaultExitStatus"), Ini("User Settings - bsmith", "DefaultSortColumn"), Ini("User Settings - bsmith", "MenuBar"), Ini("User Settings - bsmith", "TimeZone"), Ini("User Settings - bsmith", "DefaultDepartment")})
+                               Assert.Equal({"Gone for Day", "5", "menubar=yes", "(GMT +10:00) Hobart", "Sales", "Large", "Yes"}, _
+                                   {Ini("User Settings - bsmith", "DefaultExitStatus"), Ini("User Settings - bsmith", "DefaultSortColumn"), Ini("User Settings - bsmith", "MenuBar"), Ini("User Settings - bsmith", "TimeZone"), Ini("User Settings - bsmith", "DefaultDepartment"), Ini("User Settings - bsmith", "GridSize"), Ini("User Settings - bsmith", "ViewPhoneExt")})
                                site.Open("wfrmMaintainUserSettings.aspx")
                                Assert.Equal({"Gone for Day", "5", "menubar=yes", "(GMT +10:00) Hobart", "Sales"}, _
                                    {site.Field("ddlExitStatus"), site.Field("ddlSortColumn"), site.Field("rblMenuBar"), site.Field("cboTimeZone"), site.Field("cboDepartment")})
                            Finally
-                               For Each strKey As String In {"DefaultExitStatus", "DefaultSortColumn", "MenuBar", "TimeZone", "DefaultDepartment"}
+                               For Each strKey As String In {"DefaultExitStatus", "DefaultSortColumn", "MenuBar", "TimeZone", "DefaultDepartment", "GridSize", "ViewPhoneExt"}
                                    modMain.gIniWrite("User Settings - bsmith", strKey, "")
                                Next
                            End Try
@@ -187,6 +189,28 @@ Public Class SettingsPagesTests
                                site.FillFile("File1", strIni).Click("btnSave2")
                                Assert.Equal(strIni, Ini("Options", "AlternateINI"))
                                Assert.Contains("window.open('login.aspx'", site.Html)
+                           Finally
+                               modMain.giniPath = HttpRuntime.AppDomainAppPath & "Data/Staff Tracker.ini"
+                               modMain.gIniWrite("Options", "AlternateINI", "")
+                           End Try
+                       End Sub)
+    End Sub
+
+    ' Before log-in a link is saved only while the configuration stops the log-in.
+    <Fact>
+    Public Sub DatabaseLink_BeforeLogIn_SavedOnlyWhenTheLogInCannotStart()
+        WebSite.Hosted(Sub(a)
+                           Dim strIni As String = IO.Path.GetTempPath() & "Staff Tracker.ini"
+                           IO.File.Copy(HttpRuntime.AppDomainAppPath & "Data/Staff Tracker.ini", strIni, True)
+                           Dim site As WebSite = New WebSite(True)
+                           Try
+                               site.Open("wfrmMaintainDatabaseLink.aspx").FillFile("File1", strIni).Click("btnSave2")
+                               Assert.Contains("window.open('login.aspx'", site.Html)
+                               Assert.Equal("", Ini("Options", "AlternateINI") & "")
+
+                               modMain.gIniWrite("Options", "AlternateINI", strIni & ".gone")
+                               site.Open("wfrmMaintainDatabaseLink.aspx").FillFile("File1", strIni).Click("btnSave2")
+                               Assert.Equal(strIni, Ini("Options", "AlternateINI"))
                            Finally
                                modMain.giniPath = HttpRuntime.AppDomainAppPath & "Data/Staff Tracker.ini"
                                modMain.gIniWrite("Options", "AlternateINI", "")

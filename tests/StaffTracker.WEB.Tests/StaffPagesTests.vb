@@ -10,26 +10,30 @@ Imports Xunit
 Public Class StaffPagesTests
 
     ' The staff list's New button opens the staff page; the new staff member is listed, then opened
-    ' from the list to be changed and deleted (after a confirmation).
+    ' from the list to be changed (the password kept, never sent to the browser) and deleted (after a
+    ' confirmation), by Staff ID: another staff member of that name keeps his status.
     <Fact>
     Public Sub Staff_AddEditDelete()
         Dim site As WebSite = New WebSite().LogIn("admin", "admin")
         Try
             site.Open("wfrmListStaff.aspx").Click("btnNew")
             site.Open("wfrmMaintainStaff.aspx").Fill("txtStaffID", "t8staff").Fill("cboTitle", "Mr").Fill("txtFirstName", "Dan").Fill("txtLastName", "Brown")
-            site.Fill("cboDepartment", "Sales").Fill("txtPhone", "204").Fill("chkPasswordForWeb", "on").Fill("txtPassword", "pw").Click("btnUpdate")
+            site.Fill("cboDepartment", "Sales").Fill("txtPhone", "204").Fill("chkPasswordForWeb", "on").Fill("txtPassword", "t8pass").Click("btnUpdate")
 
             Assert.Contains("window.open('wfrmListStaff.aspx'", site.Html)
-            Assert.Equal("pw|Mr|Brown|Dan|Sales|204|1", WebSite.Sql("StaffTrackerSystem.mdb", "SELECT [Password] || '|' || Title || '|' || Surname || '|' || strFirstName || '|' || [Phone Number] || '|' || Position || '|' || [Employment Type] FROM tblStaff WHERE [Staff ID] = 't8staff'"))
+            Assert.Equal("t8pass|Mr|Brown|Dan|Sales|204|1", WebSite.Sql("StaffTrackerSystem.mdb", "SELECT [Password] || '|' || Title || '|' || Surname || '|' || strFirstName || '|' || [Phone Number] || '|' || Position || '|' || [Employment Type] FROM tblStaff WHERE [Staff ID] = 't8staff'"))
             Assert.Equal("Unknown|Dan Brown|Sales|204", WebSite.Sql("StaffTracker.mdb", "SELECT strLocation || '|' || strName || '|' || strPhone || '|' || strPhoneExt FROM tblLocation WHERE strF2 = 't8staff'"))
             Assert.Contains("<td>Dan Brown</td><td>Sales</td><td>204</td>", site.Open("wfrmListStaff.aspx").Html)
 
             site.Click("t8staff")
             Assert.Equal("****************", site.Open("wfrmMaintainStaff.aspx").Field("txtPassword"))
+            Assert.DoesNotContain("t8pass", site.Html & Text.Encoding.UTF8.GetString(Convert.FromBase64String(site.Field("__VIEWSTATE"))))
             site.Fill("txtPhone", "205").Click("btnUpdate")
-            Assert.Equal("pw|205", WebSite.Sql("StaffTrackerSystem.mdb", "SELECT [Password] || '|' || Position FROM tblStaff WHERE [Staff ID] = 't8staff'"))
+            Assert.DoesNotContain("unable to continue", site.Html)
+            Assert.Equal("t8pass|205", WebSite.Sql("StaffTrackerSystem.mdb", "SELECT [Password] || '|' || Position FROM tblStaff WHERE [Staff ID] = 't8staff'"))
             Assert.Equal("205", WebSite.Sql("StaffTracker.mdb", "SELECT strPhoneExt FROM tblLocation WHERE strF2 = 't8staff'"))
 
+            WebSite.Sql("StaffTracker.mdb", "INSERT INTO tblLocation (strLocation, strName, strF2) VALUES ('In', 'Dan Brown', 't8other')")
             site.Open("wfrmListStaff.aspx").Click("t8staff")
             site.Open("wfrmMaintainStaff.aspx").Click("btnDelete")
             Assert.Contains("Please click on the Confirm Deletion button to delete the staff record.", site.Html)
@@ -37,9 +41,10 @@ Public Class StaffPagesTests
             Assert.DoesNotContain("t8staff", site.Open("wfrmListStaff.aspx").Html)
             Assert.Null(WebSite.Sql("StaffTrackerSystem.mdb", "SELECT 1 FROM tblStaff WHERE [Staff ID] = 't8staff'"))
             Assert.Null(WebSite.Sql("StaffTracker.mdb", "SELECT 1 FROM tblLocation WHERE strF2 = 't8staff'"))
+            Assert.Equal("In", WebSite.Sql("StaffTracker.mdb", "SELECT strLocation FROM tblLocation WHERE strF2 = 't8other'"))
         Finally
             WebSite.Sql("StaffTrackerSystem.mdb", "DELETE FROM tblStaff WHERE [Staff ID] = 't8staff'")
-            WebSite.Sql("StaffTracker.mdb", "DELETE FROM tblLocation WHERE strF2 = 't8staff'")
+            WebSite.Sql("StaffTracker.mdb", "DELETE FROM tblLocation WHERE strF2 IN ('t8staff', 't8other')")
         End Try
     End Sub
 
@@ -201,18 +206,18 @@ Public Class StaffPagesTests
         End Try
     End Sub
 
-    ' Staff are imported from a file on the server; a Staff ID already there is left alone unless
-    ' Overwrite is ticked.
+    ' Staff are imported from a file in Data/ (a blank line passed over); a Staff ID already there is
+    ' left alone unless Overwrite is ticked.
     <Fact>
     Public Sub ImportStaff()
-        Dim strFile As String = Path.GetTempFileName()
-        File.WriteAllLines(strFile, {"Staff ID,Title,Surname,Firstname,Department,PhoneExt", "t8import,Ms,Hill,Emma,Administration,206"})
+        Dim strFile As String = WebSite.SiteDir() & "Data/t8import.csv"
+        File.WriteAllLines(strFile, {"Staff ID,Title,Surname,Firstname,Department,PhoneExt", "t8import,Ms,Hill,Emma,Administration,206", ""})
         Dim site As WebSite = New WebSite().LogIn("admin", "admin").Open("wfrmImportExport.aspx")
         Try
-            site.Fill("txtImportFileName", strFile & ".none").Click("btnImport")
+            site.Fill("txtImportFileName", "t8import.none").Click("btnImport")
             Assert.Contains(">That file does not exist.</span>", site.Html)
 
-            site.Fill("txtImportFileName", strFile).Click("btnImport")
+            site.Fill("txtImportFileName", "t8import.csv").Click("btnImport")
             Assert.Contains(">Import was completed successfully. 1 staff records imported.</span>", site.Html)
             Assert.Equal("Ms|Hill|Emma|Administration|206", WebSite.Sql("StaffTrackerSystem.mdb", "SELECT Title || '|' || Surname || '|' || strFirstName || '|' || [Phone Number] || '|' || Position FROM tblStaff WHERE [Staff ID] = 't8import'"))
             Assert.Equal("Unknown|Emma Hill|Administration|206", WebSite.Sql("StaffTracker.mdb", "SELECT strLocation || '|' || strName || '|' || strPhone || '|' || strPhoneExt FROM tblLocation WHERE strF2 = 't8import'"))
