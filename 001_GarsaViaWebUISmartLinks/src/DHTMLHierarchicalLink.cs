@@ -425,9 +425,8 @@ namespace GarsaVia.Web.UI.SmartLinks
 					}
 					else
 					{
-						// Values other than null and int become string literals with only double
-						// quotes escaped.
-						writer.Write("\"" + entry.Value.ToString().Replace("\"", "\\\"") + "\"");
+						// Values other than null and int become escaped string literals.
+						writer.Write("\"" + SmartLinkUtils.ScriptString(entry.Value.ToString()) + "\"");
 					}
 				}
 				
@@ -739,10 +738,9 @@ namespace GarsaVia.Web.UI.SmartLinks
 
 				string template = new StreamReader(stream).ReadToEnd();
 
-				// Flattens the markup into one line and escapes double quotes so it can sit inside
-				// a JavaScript string literal. Example: "\r\n\t<b>\"x\"</b>\r\n" becomes
-				// "<b>\\\"x\\\"</b>".
-				return template.Replace("\r\n\t", " ").Replace("\r\n", "").Replace("\t", "").Replace("\"", "\\\"").Trim();
+				// Flattens the markup into one line and escapes it so it can sit inside a JavaScript
+				// string literal. Example: "\r\n\t<b>\"x\"</b>\r\n" becomes "<b>\\\"x\\\"<\\/b>".
+				return SmartLinkUtils.ScriptString(template.Replace("\r\n\t", " ").Replace("\r\n", "").Replace("\t", "").Trim());
 			}
 
 

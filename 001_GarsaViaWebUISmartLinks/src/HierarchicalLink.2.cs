@@ -607,7 +607,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 			if(inherited && cachedValues.Contains(name))
 			{
 				value = (object)cachedValues[name];
-				return true;
+				return value != null;
 			}
 
 			value = null;
@@ -726,8 +726,8 @@ namespace GarsaVia.Web.UI.SmartLinks
 			}
 			finally
 			{
-				// Inherited misses are cached as null too, so later inherited calls return true
-				// with a null value.
+				// Inherited misses are cached as null too, so later inherited calls return false
+				// at once.
 				if(value != null || inherited)
 				{
 					cachedValues[name] = value;
@@ -855,7 +855,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 
 					if(DataBoundUrlRoot != null && DataBoundUrlRoot != string.Empty)
 					{
-						staticUrl = SmartLinkUtils.MakeRelative(Core.SmartLinkContext.HttpContext.Request.Url, Core.SmartLinkContext.HttpContext.Session.IsCookieless, staticUrl);
+						staticUrl = SmartLinkUtils.MakeRelative(Core.SmartLinkContext.HttpContext.Request.Url, Core.SmartLinkContext.HttpContext.Session != null && Core.SmartLinkContext.HttpContext.Session.IsCookieless, staticUrl);
 					}
 				}
 
@@ -955,6 +955,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 			{
 				dataItem = value;
 				dataItemType = (value == null) ? null : value.GetType();
+				cachedValues.Clear();
 			}
 		}
 
@@ -1134,7 +1135,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 
 		/// <summary>
 		/// Only one default per core: setting true replaces the previous default, and setting false
-		/// also marks this node.
+		/// clears it when it is this node.
 		/// </summary>
 		public bool Default
 		{
@@ -1144,7 +1145,14 @@ namespace GarsaVia.Web.UI.SmartLinks
 			}
 			set
 			{
-				Core.DefaultNodeID = QueryID;
+				if(value)
+				{
+					Core.DefaultNodeID = QueryID;
+				}
+				else if(Default)
+				{
+					Core.DefaultNodeID = null;
+				}
 			}
 		}
 

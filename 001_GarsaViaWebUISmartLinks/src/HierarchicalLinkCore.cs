@@ -777,7 +777,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 				if(nodeNameAttribute==null)
 				{
 					// Cover ie6+ scenarios and cases when Opera is running with IE mode on.
-					if(HttpContext.Request.UserAgent.IndexOf("Opera")!=-1)  // Opera
+					if(HttpContext.Request.UserAgent!=null && HttpContext.Request.UserAgent.IndexOf("Opera")!=-1)  // Opera
 						nodeNameAttribute = HttpContext.Request.Browser.MajorVersion >= 7 ? "id" : "name";
 					else  
 						nodeNameAttribute = HttpContext.Request.Browser.ActiveXControls ? "id" : "name";
@@ -1165,7 +1165,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 			baseUrl = Origin.NamingContainer.ResolveUrl(baseUrl);
 			// The session id is removed from the resolved base in cookieless mode, so it is not
 			// embedded in the generated link.
-			if(HttpContext.Session.IsCookieless)
+			if(HttpContext.Session!=null && HttpContext.Session.IsCookieless)
 				baseUrl = SmartLinkUtils.CleanUrlFromSessionID(baseUrl);
 
 			// just trying to be polite on the ui...

@@ -75,7 +75,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 									onRightClick,
 									onMouseOver,
 									onMouseOut,
-									"'" + RootNode.GetValue("DummyImageUrl", dummyImageUrl, true) + "'",
+									"'" + SmartLinkUtils.ScriptString(Convert.ToString(RootNode.GetValue("DummyImageUrl", dummyImageUrl, true))) + "'",
 									childsInstance,
 									defaultTemplateSet == null ? "null" : defaultTemplateSet.InstanceSlot.ToString(),
 									((int)EventModel).ToString(),

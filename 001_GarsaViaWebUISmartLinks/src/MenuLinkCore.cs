@@ -293,10 +293,10 @@ namespace GarsaVia.Web.UI.SmartLinks
 		{
 			IDictionary state = (IDictionary) base.Save();
 
-			// Only the type's FullName is stored. Load rebuilds a fresh instance through the
-			// parameterless constructor, so no instance state survives the round trip.
+			// Only the type's assembly-qualified name is stored. Load rebuilds a fresh instance
+			// through the parameterless constructor, so no instance state survives the round trip.
 			if (LayoutManager != null)
-				state["LayoutManager"] = LayoutManager.GetType().FullName;
+				state["LayoutManager"] = LayoutManager.GetType().AssemblyQualifiedName;
 
 			// -1 means unset, and unset sizes are left out of the saved state.
 			if (Width != -1)
@@ -321,8 +321,8 @@ namespace GarsaVia.Web.UI.SmartLinks
 			object stateObj = state["LayoutManager"];
 			if (stateObj != null)
 			{
-				// Without throwOnError this returns null for a name it cannot resolve. A name
-				// without an assembly only resolves from the calling assembly or mscorlib.
+				// Without throwOnError this returns null for a name it cannot resolve; Save stores
+				// the assembly-qualified name, so a type of any assembly resolves.
 				Type t = Type.GetType((string) stateObj);
 
 				ConstructorInfo ci = t.GetConstructor(new Type[0]);

@@ -43,9 +43,9 @@ namespace GarsaVia.Web.UI.SmartLinks
 		{
 			if (customType == null || customType == String.Empty) customType = "Default";
 			
-			// Parts are joined with no separator, so distinct combinations could in principle
-			// produce the same key.
-			string key = type.ToString() + state.ToString() + customType + kind;
+			// Parts are joined with a separator that no type, state or kind name holds, so
+			// distinct combinations give distinct keys.
+			string key = type.ToString() + "|" + state.ToString() + "|" + customType + "|" + kind;
 			ITemplate tpl = (ITemplate)templatesResolutionMap[key];
 			if (tpl == null) {
 				// A null entry stored under this key counts as resolved; no search is repeated.

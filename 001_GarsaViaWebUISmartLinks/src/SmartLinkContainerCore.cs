@@ -38,7 +38,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 						container.Uri.QueryParams.Add(param);
 					}
 
-					else if (container.Uri.QueryParams.IndexOf(param) != -1)
+					else if (container.Uri.QueryParams.IndexOf(param) == -1)
 						container.Uri.QueryParams.Add(param);
 
 					else
@@ -523,6 +523,8 @@ namespace GarsaVia.Web.UI.SmartLinks
 						container.CleanUri(param, replace);
 						container.CleanChildUriRecursively(exclude, param, replace);
 					}
+					else
+						CleanChildUri(control, exclude, param, replace);
 				}
 			}
 		}

@@ -1035,7 +1035,8 @@ namespace GarsaVia.Web.UI.SmartLinks
         /// </summary>
         internal static String LoadTextResource(String name)
         {
-            return new StreamReader(typeof(SmartLinkCore).Assembly.GetManifestResourceStream(name)).ReadToEnd();
+            using (StreamReader reader = new StreamReader(typeof(SmartLinkCore).Assembly.GetManifestResourceStream(name)))
+                return reader.ReadToEnd();
         }
 
 

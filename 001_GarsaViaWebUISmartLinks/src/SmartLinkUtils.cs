@@ -76,7 +76,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 			Uri uri = new Uri(
 				baseUri.Scheme + "://" + baseUri.Host +
 				(baseUri.IsDefaultPort ? "" : ":" + baseUri.Port) +
-				(url[0] == '/' ? url : "/" + url));
+				(url == string.Empty ? baseUri.AbsolutePath : url[0] == '/' ? url : "/" + url));
 
 			string normalizedUrl = baseUri.MakeRelative(uri) + queryString;
 			// Same page as the base: falls back to the base page's query, or its file name when it
@@ -88,7 +88,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 				if (i != -1)
 					normalizedUrl = normalizedUrl.Substring(i);
 
-				i = normalizedUrl.LastIndexOf('/');
+				i = normalizedUrl.StartsWith("?") ? -1 : normalizedUrl.LastIndexOf('/');
 				if (i != -1)
 					normalizedUrl = normalizedUrl.Substring(i + 1);
 			}
@@ -156,6 +156,10 @@ namespace GarsaVia.Web.UI.SmartLinks
 			Font font = new Font (ff, 100.0f, style);
 			SizeF sizef = g.MeasureString (text, font);
 
+			font.Dispose();
+			g.Dispose();
+			bitmap.Dispose();
+
 			return (int)((fontSize * (sizef.Width / sizef.Height) + text.Length) * f);
 		}
 
@@ -175,6 +179,16 @@ namespace GarsaVia.Web.UI.SmartLinks
 			{
 				return "\n//--></script>";
 			}
+		}
+
+		/// <summary>
+		/// The text for the inside of a quoted JavaScript string in a script block: backslash,
+		/// quotes and line breaks escaped, and the slash of a closing tag too, so the text cannot
+		/// end the block.
+		/// </summary>
+		public static string ScriptString(string text)
+		{
+			return text.Replace("\\", "\\\\").Replace("\"", "\\\"").Replace("'", "\\'").Replace("\r", "\\r").Replace("\n", "\\n").Replace("</", "<\\/");
 		}
 
 		public static MemberInfo GetMemberByName(object instance, string name)

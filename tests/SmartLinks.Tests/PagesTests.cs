@@ -54,5 +54,19 @@ namespace SmartLinks.Tests
 				Assert.Contains("<span id=\"Clicked\">viewAudit</span>",
 					Encoding.UTF8.GetString(client.UploadValues(Site + "UserMenu.aspx", post)));
 		}
+
+		[Fact]
+		public void ItemTextBackslashesAndTemplateLineBreaksAreEscapedInTheScript()
+		{
+			string page = Get("Shares.aspx");
+			Assert.Contains(@"(""\\\\server\\staff"",", page);
+			Assert.Contains(@"=""<div>\n"";", page);
+		}
+
+		[Fact]
+		public void PageWithoutSessionStateLinksItemsUnderTheirDataBoundRoot()
+		{
+			Assert.Contains("\"shares/staff?Menu=staff\"", Get("NoSession.aspx"));
+		}
 	}
 }
