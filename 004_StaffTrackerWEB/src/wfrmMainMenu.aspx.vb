@@ -904,6 +904,8 @@ Public Class wfrmMainMenu
 				ViewState("userphone") = getDBFieldString(rsFind, 2)
 				ViewState("userdepartment") = getDBFieldString(rsFind, 3)
 			Else
+				rsFind.Close()
+				OleDbConnection2.Close()
 				Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E20003a).<p>")
 				Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
 			End If
@@ -911,6 +913,7 @@ Public Class wfrmMainMenu
 
 			OleDbConnection2.Close()
 		Catch exGetName As OleDbException
+			OleDbConnection2.Close()
 			Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E20003b).<p>")
 			Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
 		End Try
@@ -953,6 +956,7 @@ Public Class wfrmMainMenu
 			End If
 			OleDbConnection1.Close()
 		Catch exCheckLocRec As OleDbException
+			OleDbConnection1.Close()
 			Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E20004).<p>")
 			Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
 		End Try

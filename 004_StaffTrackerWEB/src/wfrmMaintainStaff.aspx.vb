@@ -124,6 +124,7 @@ Public Class wfrmMaintainStaff
             End If
             OleDbConnection1.Close()
         Catch ex As Exception
+            OleDbConnection1.Close()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E40002).<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
         End Try
@@ -415,6 +416,7 @@ Public Class wfrmMaintainStaff
             starsDataRead.Close()
             OleDbConnection1.Close()
         Catch ex As Exception
+            OleDbConnection1.Close()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E20003)<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
         End Try
