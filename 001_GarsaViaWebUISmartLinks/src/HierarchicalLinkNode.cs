@@ -330,7 +330,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 		#region Demand
 		public void Demand()
 		{
-			Demand((IHierarchicalLinkNode)this);
+			Demand(this);
 		}
 
 		/// <summary>
@@ -606,7 +606,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 			// Only inherited lookups read the cache; direct lookups always recompute.
 			if(inherited && cachedValues.Contains(name))
 			{
-				value = (object)cachedValues[name];
+				value = cachedValues[name];
 				return value != null;
 			}
 
@@ -698,7 +698,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 
 				// Follows an alias chain, e.g. A maps to B maps to C, trying each in turn; a
 				// cyclic chain would never end.
-				for(string mem = (string)Owner.FieldsInterchangeability[name]; mem != null; mem = (string)Owner.FieldsInterchangeability[mem])
+				for(string mem = Owner.FieldsInterchangeability[name]; mem != null; mem = Owner.FieldsInterchangeability[mem])
 				{
 					if(Eval(mem, ref value, false))
 					{
@@ -1174,7 +1174,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 					return StaticUrl;
 				}
 
-				return ((ISmartLinkCore)Core).ConstructAttributedHRef(QueryID + Core.StateString, BaseUrl);
+				return Core.ConstructAttributedHRef(QueryID + Core.StateString, BaseUrl);
 			}
 		}
 
@@ -1185,7 +1185,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 		{
 			if(Core.FireServerEvent(e))
 			{
-				OnServerClick((EventArgs)e);
+				OnServerClick(e);
 
 				return true;
 			}

@@ -1246,7 +1246,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 			// Applies the popup size offset of the node's own template set, so equalised widths
 			// can leave room for the popup container's border.
 			lm.UpdatePopupSize((IMenuLinkNode)node.Node,
-				((MenuLink.NodeDesc)node).TemplateSet.TemplateSet.PopupSizeOffset);
+				node.TemplateSet.TemplateSet.PopupSizeOffset);
 
 			foreach (NodeDesc childDesc in node.Children)
 				UpdateNodesSize(childDesc, lm);

@@ -32,7 +32,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 			if (OnHidePopup != null && OnHidePopup != String.Empty) htState["OnHidePopup"] = OnHidePopup;
 
 			// internal state members
-			if (OverlappingMode != GarsaVia.Web.UI.SmartLinks.OverlappingMode.Default) htState["OverlappingMode"] = (int)1;
+			if (OverlappingMode != GarsaVia.Web.UI.SmartLinks.OverlappingMode.Default) htState["OverlappingMode"] = 1;
 
 			states[1] = htState;
 

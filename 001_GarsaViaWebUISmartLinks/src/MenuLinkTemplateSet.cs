@@ -56,7 +56,7 @@ namespace GarsaVia.Web.UI.SmartLinks
         /// </summary>
         public IEnumerator GetEnumerator()
         {
-            return (IEnumerator)templateSetImpl.GetEnumerator();
+            return templateSetImpl.GetEnumerator();
         }
         public MenuLinkTemplateSet()
         {

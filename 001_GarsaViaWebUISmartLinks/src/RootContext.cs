@@ -576,7 +576,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 				httpContext.Items.Add(typeof(IRootContext), context = new RootContext(httpContext, page));
 			}
 
-			return context as IRootContext;
+			return context;
 		}
 
 		#endregion
