@@ -59,7 +59,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 						while (true) {
 							MenuLink.NodeState myState = state;
 							// State falls back ActiveSelected, Selected, Active, Normal, stopping
-							// once the state reaches zero.
+							// once the state reaches Normal.
 							while (true) {
 								foreach (MenuLinkTemplateDesc desc in tplSet) {
 									if (desc.State == myState && desc.Kind == myKind && desc.Type == myType) {
@@ -68,24 +68,24 @@ namespace GarsaVia.Web.UI.SmartLinks
 									}
 								}
 
-								if (tpl != null || (int)myState == 0) break;
+								if (tpl != null || myState == MenuLink.NodeState.Normal) break;
 
 								if (myState == MenuLink.NodeState.ActiveSelected) myState = MenuLink.NodeState.Selected;
 								else if (myState == MenuLink.NodeState.Selected) myState = MenuLink.NodeState.Active;
 								else if (myState == MenuLink.NodeState.Active) myState = MenuLink.NodeState.Normal;
 							}
 					
-							if (tpl != null || (int)myKind == 0) break;
+							if (tpl != null || myKind == MenuLink.NodeKind.Default) break;
 							// Retries every state with the default kind before the type changes.
 							myKind = MenuLink.NodeKind.Default;
 						}
 
 						if (tpl != null) break;
 
-						// From type zero, only zero tries TopLevelLeaf and Branch tries
+						// From Leaf, only a Leaf node tries TopLevelLeaf and Branch tries
 						// TopLevelBranch; other types stop the search.
-						if ((int)myType == 0) {
-							if ((int)type == 0) {
+						if (myType == MenuLink.NodeType.Leaf) {
+							if (type == MenuLink.NodeType.Leaf) {
 								myType = MenuLink.NodeType.TopLevelLeaf;
 							} else if (type == MenuLink.NodeType.Branch) {
 								myType = MenuLink.NodeType.TopLevelBranch;
