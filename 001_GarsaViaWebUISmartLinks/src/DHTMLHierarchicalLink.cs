@@ -230,12 +230,12 @@ namespace GarsaVia.Web.UI.SmartLinks
 				object constructorName = constructors[desc.ConstructorIndex];
 				if (constructorName == null)
 				{
-					desc.RenderContructor(scripting.AllocateClientSideName(), writer, preloadFields);
+					desc.RenderConstructor(scripting.AllocateClientSideName(), writer, preloadFields);
 					constructors[desc.ConstructorIndex] = desc.ConstructorName;
 				}
 				else
 				{
-					desc.RenderContructor((string)constructorName, null, preloadFields);
+					desc.RenderConstructor((string)constructorName, null, preloadFields);
 				}
 			}
 
@@ -397,7 +397,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 
 			public void RenderStructure(HtmlTextWriter writer)
 			{
-					// The argument order must match RenderContructor: bindings in dictionary
+					// The argument order must match RenderConstructor: bindings in dictionary
 					// order, then the template-set slot, then the optional postback flag, then the
 					// child calls.
 					writer.Write(ConstructorName + "(");
@@ -527,7 +527,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 
 
 			public string ConstructorName { get { return constructorName; } }
-			public void RenderContructor(string constructorName, HtmlTextWriter writer, IList preloadFields)
+			public void RenderConstructor(string constructorName, HtmlTextWriter writer, IList preloadFields)
 			{
 				this.constructorName = constructorName;
 
@@ -594,7 +594,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 			{
 				object value = null;
 
-				IHierarchicalLinkCore surogate = (IHierarchicalLinkCore)((IControl)Node.Owner.Control).Core;
+				IHierarchicalLinkCore surrogate = (IHierarchicalLinkCore)((IControl)Node.Owner.Control).Core;
 
 				OnDataBind(dataBindings);
 
@@ -610,7 +610,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 
 					if (Node.Eval(f, ref value, Parent == null))
 					{
-						dataBindings[field] = surogate.TransformRelativeValue(f, value, Node.DataBoundUrlRoot);
+						dataBindings[field] = surrogate.TransformRelativeValue(f, value, Node.DataBoundUrlRoot);
 					}
 					else
 					{
@@ -646,7 +646,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 									string f = field.Substring(1);
 									if (node.Eval(f, ref value, Parent == null))
 									{
-										dataBindings[field] = surogate.TransformRelativeValue(f, value, node.DataBoundUrlRoot);
+										dataBindings[field] = surrogate.TransformRelativeValue(f, value, node.DataBoundUrlRoot);
 									}
 									else
 									{
@@ -684,7 +684,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 						string f = field.Substring(1);
 						if (Node.Eval(f, ref value, Parent == null))
 						{
-							dataBindings[field] = surogate.TransformRelativeValue(f, value, Node.DataBoundUrlRoot);
+							dataBindings[field] = surrogate.TransformRelativeValue(f, value, Node.DataBoundUrlRoot);
 						}
 						else
 						{

@@ -265,13 +265,13 @@ namespace GarsaVia.Web.UI.SmartLinks
 		private LinkEventHandler serverClick;
 
 		private IHierarchicalLinkCore core;
-		private IHierarchicalLinkNode __parent;
+		private IHierarchicalLinkNode parent;
 		#endregion
 		#region Constructor
 		public HierarchicalLinkNode(IHierarchicalLinkCore core, IHierarchicalLinkNode parent) : base(parent)
 		{
 			this.core = core;
-			this.__parent = parent;
+			this.parent = parent;
 			clientSideObject = new ClientSideObjectImpl(null, core.SmartLinkContext);
 		}
 
@@ -291,7 +291,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 		}
 		void IHierarchicalLinkNodeInternal.SetParent(IHierarchicalLinkNode newParent)
 		{
-			__parent = newParent;
+			parent = newParent;
 		}
 
 
@@ -1051,7 +1051,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 		{
 			get
 			{
-				return __parent;
+				return parent;
 			}
 		}
 

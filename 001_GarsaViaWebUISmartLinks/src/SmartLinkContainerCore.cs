@@ -28,11 +28,11 @@ namespace GarsaVia.Web.UI.SmartLinks
 			{
 				if (theway is LinkBehavior)
 				{
-					LinkBehavior bahavior = (LinkBehavior)theway;
+					LinkBehavior behavior = (LinkBehavior)theway;
 
 					// Radio drops every parameter with that name and then adds this one, so one
 					// value per name remains.
-					if (bahavior == LinkBehavior.Radio)
+					if (behavior == LinkBehavior.Radio)
 					{
 						container.Uri.QueryParams.Remove(param.Name);
 						container.Uri.QueryParams.Add(param);

@@ -46,18 +46,18 @@ namespace GarsaVia.Web.UI.SmartLinks
             }
         }
 
-        private LinkEventHandler _checkPermissons;
+        private LinkEventHandler _checkPermissions;
         public event LinkEventHandler CheckPermissions
         {
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-                _checkPermissons += value;
+                _checkPermissions += value;
             }
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                _checkPermissons -= value;
+                _checkPermissions -= value;
             }
         }
 
@@ -78,9 +78,9 @@ namespace GarsaVia.Web.UI.SmartLinks
 
         protected void FireCheckPermissions(ISmartLink link)
         {
-            if (_checkPermissons != null)
+            if (_checkPermissions != null)
             {
-                _checkPermissons(Origin, new LinkEventArgs(link, null));
+                _checkPermissions(Origin, new LinkEventArgs(link, null));
             }
         }
 
