@@ -11,7 +11,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 	/// </summary>
 	public class QueryParam
 	{
-		private object First, Second;
+		private string name, value;
 
 		#region Constructors
 
@@ -22,8 +22,8 @@ namespace GarsaVia.Web.UI.SmartLinks
 
 		public QueryParam(string name, string value)
 		{
-			First = name;
-			Second = value;
+			this.name = name;
+			this.value = value;
 		}
 
 		public QueryParam(string name, string value, string attribute) : this(name, value)
@@ -39,12 +39,12 @@ namespace GarsaVia.Web.UI.SmartLinks
 		{
 			get
 			{
-				return (string)(First);
+				return name;
 			}
 
 			set
 			{
-				First = value;
+				name = value;
 			}
 		}
 
@@ -52,12 +52,12 @@ namespace GarsaVia.Web.UI.SmartLinks
 		{
 			get
 			{
-				return (string)(Second);
+				return this.value;
 			}
 
 			set
 			{
-				Second = value;
+				this.value = value;
 			}
 		}
 
