@@ -1225,8 +1225,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 				if(EventModel == EventModel.Alternative)
 					if(RootNode != null)
 					{
-						IHierarchicalLinkNode node = RootNode.Nodes.Find(defaultNodeID);
-						SelectedNode = node;
+						SelectedNode = RootNode.Nodes.Find(defaultNodeID);
 					}
 			}
 		}

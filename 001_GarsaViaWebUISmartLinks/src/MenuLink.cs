@@ -1072,8 +1072,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 
 		protected virtual IHierarchicalLinkNode CreateNode(IHierarchicalLinkNode parent)
 		{
-			IHierarchicalLinkNode node = new MenuLinkNode(MenuLinkCore, parent);
-			return node;
+			return new MenuLinkNode(MenuLinkCore, parent);
 		}
 
 		protected override ISmartLinkCore CreateSmartLinkCore()

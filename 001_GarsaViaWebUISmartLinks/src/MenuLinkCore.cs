@@ -281,8 +281,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 
 		protected override IHierarchicalLinkNode CreateRootNode()
 		{
-			IHierarchicalLinkNode node = new RootMenuLinkNode(this);
-			return node;
+			return new RootMenuLinkNode(this);
 		}
 	}
 

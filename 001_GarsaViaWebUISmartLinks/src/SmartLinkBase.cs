@@ -45,8 +45,7 @@ namespace GarsaVia.Web.UI.SmartLinks
 		#region Designer Support
 		protected virtual void CreatePropertyBag()
 		{
-			PropertyBag bag = new PropertyBag();
-			this.core = bag;
+			this.core = new PropertyBag();
 		}
 
 		protected void SetDefaultDesignTimeValue(string name, object value)

@@ -978,8 +978,7 @@ namespace GarsaVia.Web.UI.SmartLinks
         /// </summary>
         public virtual void FalsifyParam(IQueryParameters queryParams, QueryParam param)
         {
-            LinkBehavior behaviour = Behavior;
-            if (behaviour == LinkBehavior.Radio)
+            if (Behavior == LinkBehavior.Radio)
             {
                 queryParams.Remove(param.Name);
                 queryParams.Add(param);
