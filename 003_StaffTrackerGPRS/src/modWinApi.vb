@@ -24,7 +24,7 @@ Module modWinApi
         getWindowsUserName = ""
         strBuffer = Space(255)
         ' Must match the buffer length above.
-        lngLen = CInt(255)
+        lngLen = 255
         ' Nonzero means success; on failure the empty string set above is returned.
         If GetUserName(strBuffer, lngLen) Then
             ' GetUserName writes a null-terminated name into the space-padded buffer, so keep only
