@@ -203,7 +203,6 @@ Public Class mwfrmSplash
         Dim connCheckStatus As New OleDbConnection
         Dim commCheckStatus As OleDbCommand
         Dim dbrCheckStatus As OleDbDataReader
-        Dim strTemp As String
         Dim strLocation As String
         Dim strName As String
 
@@ -217,9 +216,7 @@ Public Class mwfrmSplash
             Do While dbrCheckStatus.Read()
                 strLocation = getDBFieldString(dbrCheckStatus, 0)
                 strName = getDBFieldString(dbrCheckStatus, 1)
-                strTemp = ""
-                strTemp = strName + " - " + strLocation
-                lstPeopleStatus.Items.Add(strTemp)
+                lstPeopleStatus.Items.Add(strName + " - " + strLocation)
             Loop
             dbrCheckStatus.Close()
             connCheckStatus.Close()
@@ -349,7 +346,6 @@ Public Class mwfrmSplash
         Dim connUsers As New OleDbConnection
         Dim commUsers As OleDbCommand
         Dim dbrUsers As OleDbDataReader
-        Dim intListRecords As Integer = 0
         Dim strCurrentUser As String = ""
         Dim intLen As Integer = -1
 
