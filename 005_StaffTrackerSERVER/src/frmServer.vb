@@ -145,9 +145,9 @@ LOAD_ERR:
 
     Sub msHandleExpired()
         Dim rstData As DAO.Recordset
-        Dim dteRecordedTime, dteStatusTime As Date
-        Dim bolPassed, fStatusExpired, fStaffDeletedOrLoggedOff As Boolean
-        Dim i, n As Integer
+        Dim dteStatusTime As Date
+        Dim fStatusExpired As Boolean
+        Dim i As Integer
 
 10:     On Error GoTo HandleError
 
@@ -335,13 +335,11 @@ Open_Err:
 
     Public Function bolValidTime(ByVal strInput As String) As Boolean
         On Error GoTo GetDateFromStr_Err
-        Dim bPass As Boolean : bPass = False
         Dim tmpVal As Date
         tmpVal = TimeValue(strInput)
         Return (True)
 ' A parse failure jumps past Return, so the function ends with its default False.
 GetDateFromStr_Err:
-        bPass = False
     End Function
 
     ''' <summary>

@@ -787,7 +787,7 @@ ErrInitialise:
         ' or the logon matched, and False otherwise.
         Dim strDomain, strPassword, strUserName, strImpersonate As String
         Dim intToken As Integer
-        Dim idOriginal, idImpersonate, idCurrent As System.Security.Principal.WindowsIdentity
+        Dim idImpersonate, idCurrent As System.Security.Principal.WindowsIdentity
         Dim ctxImpersonation As System.Security.Principal.WindowsImpersonationContext
         Dim ptrToken As IntPtr
 
@@ -819,7 +819,6 @@ ErrInitialise:
 
         ' Logon type 3 is a network logon, and provider 0 is the default provider.
         If LogonUser(strUserName, strDomain, strPassword, 3, 0, intToken) Then
-            idOriginal = System.Security.Principal.WindowsIdentity.GetCurrent()
             ptrToken = New IntPtr(intToken)
             idImpersonate = New System.Security.Principal.WindowsIdentity(ptrToken)
             ' The identity holds its own copy of the token, so the logon token can be closed
@@ -881,14 +880,12 @@ ErrInitialise:
         Dim bytKey() As Byte
         Dim strBlocks(9) As String
         Dim intCounter As Short
-        Dim strDecrypted, strBlock As String
+        Dim strDecrypted As String
         Dim strKey As String
 
         strKey = strKey1 & Chr(intX)
         bytKey = cv_BytesFromString(strKey)
         blf_KeyInit(bytKey)
-
-        strBlock = New String(Chr(0), 8)
 
         ' Shorter input is padded with spaces to 320 characters, the full 10 x 32 hex length.
         strData = Left(strData & Space(320), 320)
