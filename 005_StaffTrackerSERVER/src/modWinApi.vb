@@ -13,7 +13,6 @@ Module modWinApi
 		Dim lpBuff As String
 		Dim lSize As Integer
 		Dim lReturn As Integer
-		Dim lpBuffStr As String
 		getWindowsUserName = ""
 		lpBuff = Space(255)
 		' Must match the buffer length so the API stays within it.
@@ -22,8 +21,7 @@ Module modWinApi
 		' Zero means failure; the empty string is returned.
 		If lReturn <> 0 Then
 			' The name ends at a null character; the spaces after it are padding.
-			lpBuffStr = Left(lpBuff, InStr(lpBuff, Chr(0)) - 1)
-			getWindowsUserName = lpBuffStr
+			getWindowsUserName = Left(lpBuff, InStr(lpBuff, Chr(0)) - 1)
 		End If
 	End Function
 End Module
