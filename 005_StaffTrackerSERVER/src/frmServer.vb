@@ -162,21 +162,21 @@ LOAD_ERR:
 40:         rstData = dbsDatabase.OpenRecordset("SELECT strName, strF2 from tblLocation", DAO.RecordsetTypeEnum.dbOpenDynaset)
 50:         If rstData.RecordCount <> 0 Then
 60:             rstData.MoveFirst()
-                Dim btmp As Boolean
+                Dim bolStaffFound As Boolean
 70:             Do Until rstData.EOF
 80:                 StaffMst.MoveFirst()
                     ' Reset for each location row. A row whose strF2 is null or matches no Staff
                     ' ID is deleted.
-                    btmp = False
+                    bolStaffFound = False
 90:                 Do While Not StaffMst.EOF
 100:                    If Trim(LCase("" & rstData.Fields("strF2").Value)) = Trim(LCase(Trim("" & StaffMst.Fields("Staff ID").Value))) Then
-110:                        btmp = True
+110:                        bolStaffFound = True
 120:                        Exit Do
 130:                    End If
 140:                    StaffMst.MoveNext()
 150:                Loop
                     'Does staff exist?
-160:                If Not btmp Or IsDBNull(rstData.Fields("strF2").Value) Then
+160:                If Not bolStaffFound Or IsDBNull(rstData.Fields("strF2").Value) Then
                         'Delete
 Const1:                 rstData.Delete()
                     End If
