@@ -615,10 +615,10 @@ Public Class wfrmMainMenu
 				' The reader must be closed before another command runs on the same connection.
 				' ADO.NET allows only one open reader per connection.
 				rsTemp.Close()
-				Dim OCMdasasas As OleDbCommand = New OleDbCommand("DELETE * FROM tblMessage WHERE strNameTo = ? AND strMessage = ?", OleDbConnection1)
-				OCMdasasas.Parameters.Add(New OleDbParameter("@nameto", ViewState("username") & ""))
-				OCMdasasas.Parameters.Add(New OleDbParameter("@message", CStr(Chr(&HFF))))
-				OCMdasasas.ExecuteNonQuery()
+				Dim comDelete As OleDbCommand = New OleDbCommand("DELETE * FROM tblMessage WHERE strNameTo = ? AND strMessage = ?", OleDbConnection1)
+				comDelete.Parameters.Add(New OleDbParameter("@nameto", ViewState("username") & ""))
+				comDelete.Parameters.Add(New OleDbParameter("@message", CStr(Chr(&HFF))))
+				comDelete.ExecuteNonQuery()
 
 				msExitNow()
 
@@ -1160,7 +1160,7 @@ GenericError:
 
 	Private Sub msReadSettings(ByVal strCurrentOpId As String)
 		Dim i As Integer
-		Dim ReaderState As String
+		Dim strRefresh As String
 
 		Call gfImpersonate(False, "", "", "")
 
@@ -1200,16 +1200,16 @@ GenericError:
 		' Maps the refresh setting to milliseconds for the client timer: 0 is 10 s, 1 is 30 s, 2
 		' is 60 s, 3 is 5 minutes, 4 is 10 minutes, and any other value is 10 s.
 		Select Case ViewState("gbolStaffTracker_RefreshRate")
-			Case 0 : ReaderState = Str(10000.0)
-			Case 1 : ReaderState = Str(30000.0)
-			Case 2 : ReaderState = Str(60000.0)
-			Case 3 : ReaderState = Str(300000.0)
-			Case 4 : ReaderState = Str(600000.0)
-			Case Else : ReaderState = Str(10000.0)
+			Case 0 : strRefresh = Str(10000.0)
+			Case 1 : strRefresh = Str(30000.0)
+			Case 2 : strRefresh = Str(60000.0)
+			Case 3 : strRefresh = Str(300000.0)
+			Case 4 : strRefresh = Str(600000.0)
+			Case Else : strRefresh = Str(10000.0)
 		End Select
 		' Str puts a leading space before a positive number, which would break the setInterval
 		' argument, so it is trimmed.
-		ViewState("gbolStaffTracker_RefreshRateFull") = Trim$(ReaderState)
+		ViewState("gbolStaffTracker_RefreshRateFull") = Trim$(strRefresh)
 
 		If gIniRead("User Settings - " & strCurrentOpId, "MinStartup", ViewState("gbolStaffTracker_MinStartup")) = 0 Then
 			ViewState("gbolStaffTracker_MinStartup") = "False"

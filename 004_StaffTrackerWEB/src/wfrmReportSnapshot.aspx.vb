@@ -44,57 +44,57 @@ Public Class wfrmReportSnapshot
     End Sub
 
     Private Sub msExecuteQuery()
-        Dim cnSnapsot As System.Data.OleDb.OleDbConnection
+        Dim cnSnapshot As System.Data.OleDb.OleDbConnection
         Dim cmdEmployee As System.Data.OleDb.OleDbCommand
         Dim rdrSnapshot As System.Data.OleDb.OleDbDataReader
 
         Dim cnTemp As System.Data.OleDb.OleDbException
         Dim strLocation As String
-        Dim strIn As String
-        Dim strOut As String
+        Dim strPhoneExt As String
+        Dim strDepartment As String
         Dim strNameChinese As String
-        Dim strNameEnglish As String
-        Dim strReason As String
-        Dim strInstruction As String
+        Dim strName As String
+        Dim strDueBack As String
+        Dim strComments As String
         Dim strOrder As String
 
-        cnSnapsot = New System.Data.OleDb.OleDbConnection
+        cnSnapshot = New System.Data.OleDb.OleDbConnection
         Try
             Call Main()
-            cnSnapsot.ConnectionString = gfGetDBConnectionString(ContFN)
-            cnSnapsot.Open()
+            cnSnapshot.ConnectionString = gfGetDBConnectionString(ContFN)
+            cnSnapshot.Open()
 
             'Only column names, separators and sort keywords are allowed in the ORDER BY clause.
             strOrder = System.Text.RegularExpressions.Regex.Replace(Convert.ToString(Session("reportsnapshot_order")), "[^\w\s,\[\]\.]", "")
 
-            cmdEmployee = New System.Data.OleDb.OleDbCommand("SELECT * FROM tblLocation ORDER BY " & strOrder, cnSnapsot)
+            cmdEmployee = New System.Data.OleDb.OleDbCommand("SELECT * FROM tblLocation ORDER BY " & strOrder, cnSnapshot)
             rdrSnapshot = cmdEmployee.ExecuteReader()
 
             Response.Write("<HTML><BODY><DIV style='DISPLAY: inline; FONT-SIZE: x-small; Z-INDEX: 106; LEFT: 32px; WIDTH: 1200px; FONT-FAMILY: Courier New; POSITION: absolute; TOP: 120px;' ms_positioning='FlowLayout'>")
             Do While rdrSnapshot.Read
                 ' Columns are read by position from SELECT *, so this depends on the column order
-                ' in tblLocation: 1 location, 2 name, 3 in, 4 out, 5 reason, 7 instruction.
+                ' in tblLocation: 1 location, 2 name, 3 phone ext, 4 department, 5 due back, 7 comments.
                 strLocation = getDBFieldString(rdrSnapshot, 1)
-                strNameEnglish = getDBFieldString(rdrSnapshot, 2)
-                strReason = getDBFieldString(rdrSnapshot, 5)
-                strInstruction = getDBFieldString(rdrSnapshot, 7)
-                strIn = getDBFieldString(rdrSnapshot, 3)
-                strOut = getDBFieldString(rdrSnapshot, 4)
+                strName = getDBFieldString(rdrSnapshot, 2)
+                strDueBack = getDBFieldString(rdrSnapshot, 5)
+                strComments = getDBFieldString(rdrSnapshot, 7)
+                strPhoneExt = getDBFieldString(rdrSnapshot, 3)
+                strDepartment = getDBFieldString(rdrSnapshot, 4)
 
                 ' Column widths are 15, 29, 11, 13, 13 and 32 characters, and they line up only
                 ' because the DIV uses Courier New.
-                Response.Write("<p>" & mfPad(strLocation.Trim, 15) & "&nbsp;" & mfPad(strNameEnglish.Trim, 29) & "&nbsp;" & mfPad(strReason.Trim, 11) & "&nbsp;" & mfPad(strInstruction.Trim, 13) & "&nbsp;" & mfPad(strIn.Trim, 13) & "&nbsp;" & mfPad(strOut.Trim, 32) & "&nbsp;</p>")
+                Response.Write("<p>" & mfPad(strLocation.Trim, 15) & "&nbsp;" & mfPad(strName.Trim, 29) & "&nbsp;" & mfPad(strDueBack.Trim, 11) & "&nbsp;" & mfPad(strComments.Trim, 13) & "&nbsp;" & mfPad(strPhoneExt.Trim, 13) & "&nbsp;" & mfPad(strDepartment.Trim, 32) & "&nbsp;</p>")
             Loop
 
             Response.Write("</DIV></BODY></HTML>")
 
             rdrSnapshot.Close()
-            cnSnapsot.Dispose()
+            cnSnapshot.Dispose()
             Return
 
         Catch Excep As System.Data.OleDb.OleDbException
             cnTemp = Excep
-            cnSnapsot.Dispose()
+            cnSnapshot.Dispose()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E180001)<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
         End Try
