@@ -528,7 +528,7 @@ Public Class wfrmExit
     Private Function intGuessDueBack()
         Dim dteNow As Date = Now.AddMinutes(Session("TIMEZONE_DIF"))
         Dim intHour As Integer = Val(Format(dteNow, "HH"))
-        Dim intTotalMin As Integer
+        Dim intSlot As Integer
         Dim intMin As Integer = Val(Format(dteNow, "mm"))
 
         intHour = Val(Format(dteNow, "HH"))
@@ -538,18 +538,18 @@ Public Class wfrmExit
             'Default to 'Other'
             intGuessDueBack = txtDueBack.Items.Count - 2
         Else
-            intTotalMin = intHour * 4
+            intSlot = intHour * 4
             If intMin > 45 Then
-                intTotalMin += 4
+                intSlot += 4
             ElseIf intMin > 30 Then
-                intTotalMin += 3
+                intSlot += 3
             ElseIf intMin > 15 Then
-                intTotalMin += 2
+                intSlot += 2
             ElseIf intMin > 0 Then
-                intTotalMin += 1
+                intSlot += 1
             End If
             ' After 23:30 the result reaches 96 ("Other") or 97 (the empty entry).
-            intGuessDueBack = intTotalMin + 1
+            intGuessDueBack = intSlot + 1
         End If
     End Function
 

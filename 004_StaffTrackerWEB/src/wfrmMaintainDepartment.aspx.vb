@@ -104,7 +104,7 @@ Public Class wfrmMaintainDepartment
 
         'check if department name already exists
         If (Session("departmentoption") = "add") Or (Session("departmentoption") = "add2") Then
-            intFound = msCheckLocationRecord(False)
+            intFound = msCheckDepartmentRecord(False)
             If intFound = 1 Then        'already exists
                 'warning
                 lblWarn.Text = "That Department Name already exists."
@@ -112,7 +112,7 @@ Public Class wfrmMaintainDepartment
                 Exit Sub
             End If
         Else
-            intFound = msCheckLocationRecord(True)
+            intFound = msCheckDepartmentRecord(True)
             If intFound = 1 Then        'already exists (do not count its own source record)
                 'warning
                 lblWarn.Text = "That Department Name already exists."
@@ -222,7 +222,7 @@ Public Class wfrmMaintainDepartment
 
     End Sub
 
-    Private Function msCheckLocationRecord(ByVal bolDoingEdit As Boolean) As Integer
+    Private Function msCheckDepartmentRecord(ByVal bolDoingEdit As Boolean) As Integer
 
         'lookup table to see if already exists a record
 

@@ -99,14 +99,14 @@ Public Class wfrmMaintainOtherStatus
             ' An edit excludes its own id from the duplicate check, so saving a record under
             ' its current name is not reported as a duplicate.
             If Session("statusoption") = "add" Or Session("statusoption") = "add2" Then
-                intCheckValue = Me.msCheckLocationRecord(False)
+                intCheckValue = Me.msCheckOtherStatusRecord(False)
                 If intCheckValue = 1 Then
                     lblWarn.Text = "That other status name already exists."
                     lblWarn.Visible = True
                     Exit Sub
                 End If
             Else
-                intCheckValue = Me.msCheckLocationRecord(True)
+                intCheckValue = Me.msCheckOtherStatusRecord(True)
                 If intCheckValue = 1 Then
                     lblWarn.Text = "That other status name already exists."
                     lblWarn.Visible = True
@@ -203,9 +203,9 @@ Public Class wfrmMaintainOtherStatus
     ''' Returns 1 if another row already has the trimmed name, otherwise 0. On a database error
     ''' it transfers to a warning page instead.
     ''' </summary>
-    Private Function msCheckLocationRecord(ByVal bolDoingEdit As Boolean) As Integer
+    Private Function msCheckOtherStatusRecord(ByVal bolDoingEdit As Boolean) As Integer
         Dim dtrgeneric As OleDbDataReader, cmdGeneric As OleDbCommand
-        msCheckLocationRecord = 0
+        msCheckOtherStatusRecord = 0
         Try
             OleDbConnection1.ConnectionString = WEB.modMain.gfGetDBConnectionString(WEB.modmain.gstrDatabaseName)
             OleDbConnection1.Open()
@@ -222,7 +222,7 @@ Public Class wfrmMaintainOtherStatus
             dtrgeneric = cmdGeneric.ExecuteReader()
             If dtrgeneric.Read() Then
                 'OK, this record exists
-                msCheckLocationRecord = 1
+                msCheckOtherStatusRecord = 1
             Else
                 'OK, this record doesn't exist
             End If
@@ -235,7 +235,7 @@ Public Class wfrmMaintainOtherStatus
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)
             Exit Function
         End Try
-        Return msCheckLocationRecord
+        Return msCheckOtherStatusRecord
     End Function
 
     ''' <summary>

@@ -110,8 +110,8 @@ Public Class wfrmMaintainStaff
         Try
             OleDbConnection1.ConnectionString = gfGetDBConnectionString(gstrDatabaseName)
             OleDbConnection1.Open()
-            Dim cmdGetPeople As New OleDbCommand("SELECT [strDepartmentName] FROM tblDepartment", OleDbConnection1)
-            starsDataRead = cmdGetPeople.ExecuteReader()
+            Dim cmdGetDepartments As New OleDbCommand("SELECT [strDepartmentName] FROM tblDepartment", OleDbConnection1)
+            starsDataRead = cmdGetDepartments.ExecuteReader()
             Do While starsDataRead.Read()
                 strLine = getDBFieldString(starsDataRead, 0)
                 cboDepartment.Items.Add(strLine)
@@ -406,9 +406,9 @@ Public Class wfrmMaintainStaff
 
             OleDbConnection1.ConnectionString = gfGetDBConnectionString(gstrDatabaseName)
             OleDbConnection1.Open()
-            Dim cmdCreateRecord As New OleDbCommand("SELECT * FROM tblStaff WHERE [Staff ID]=?", OleDbConnection1)
-            cmdCreateRecord.Parameters.Add(New OleDbParameter("@StaffID", Trim(txtStaffID.Text)))
-            starsDataRead = cmdCreateRecord.ExecuteReader()
+            Dim cmdGetStaff As New OleDbCommand("SELECT * FROM tblStaff WHERE [Staff ID]=?", OleDbConnection1)
+            cmdGetStaff.Parameters.Add(New OleDbParameter("@StaffID", Trim(txtStaffID.Text)))
+            starsDataRead = cmdGetStaff.ExecuteReader()
             If Not starsDataRead.Read() Then
             Else
                 intReply = 2

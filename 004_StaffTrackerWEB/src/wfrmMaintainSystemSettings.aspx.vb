@@ -263,11 +263,11 @@ Public Class wfrmSystemSettings
     End Sub
 
     Private Function msNewDatabaseLink() As Boolean
-        Dim bolError As Boolean
+        Dim bolLinked As Boolean
         Dim strTemp As String
         strTemp = LCase(Trim(File1.Value))
 
-        bolError = False
+        bolLinked = False
 
         lblWarn.Visible = True
 
@@ -281,7 +281,7 @@ Public Class wfrmSystemSettings
             lblWarn.Text = "Database Link: That is not a valid Staff Tracker.ini file."
 
         Else
-            bolError = True
+            bolLinked = True
 
             lblWarn.Visible = False
 
@@ -291,7 +291,7 @@ Public Class wfrmSystemSettings
             gIniWrite("Options", "AlternateINI", LCase(Trim(File1.Value)))
         End If
 
-        Return bolError
+        Return bolLinked
 
     End Function
 #End Region

@@ -37,16 +37,16 @@ Public Class wfrmOrderRemoveDepartment
             lblWarn.Style.Add("TEXT-ALIGN", "center")
             lblInfo.Style.Add("TEXT-ALIGN", "center")
 
-            Dim gintCount As Integer = 0
+            Dim intCount As Integer = 0
 
             'Get Department details
-            For gintCounter As Integer = 1 To 6
+            For intCounter As Integer = 1 To 6
                 ' Each of the six slots is read in turn. A result of 0 stores an empty string, so
                 ' the later comparisons with "" treat that slot as free.
-                If gIniRead("User Settings - " & Session("username"), "OtherDepartments" & gintCounter, ViewState("gbolStaffTracker_OtherDepartments(" & gintCounter & ")")) = 0 Then _
-                    ViewState.Add("gbolStaffTracker_OtherDepartments(" & gintCounter & ")", "")
+                If gIniRead("User Settings - " & Session("username"), "OtherDepartments" & intCounter, ViewState("gbolStaffTracker_OtherDepartments(" & intCounter & ")")) = 0 Then _
+                    ViewState.Add("gbolStaffTracker_OtherDepartments(" & intCounter & ")", "")
                 ' Counts the filled slots. For example, slots 1, 2 and 5 filled gives 3.
-                If ViewState("gbolStaffTracker_OtherDepartments(" & gintCounter & ")") <> "" Then gintCount += 1
+                If ViewState("gbolStaffTracker_OtherDepartments(" & intCounter & ")") <> "" Then intCount += 1
             Next
             gIniRead("User Settings - " & Session("username"), "DefaultDepartment", ViewState("gbolStaffTracker_DefaultDepartment"))
 
@@ -62,7 +62,7 @@ Public Class wfrmOrderRemoveDepartment
                 btnUpdate.ToolTip = "Click here to add a Department to the tab list."
 
                 'don't allow adding of more than 6
-                If gintCount >= 6 Then
+                If intCount >= 6 Then
                     ' With six filled slots, btnUpdate_Click would find no empty slot to write
                     ' into.
                     btnUpdate.Enabled = False
@@ -74,12 +74,12 @@ Public Class wfrmOrderRemoveDepartment
                 Response.Write("<TITLE>Staff Tracker.WEB : Order Department Tabs (" & Session("username") & ")</TITLE>")
                 ' cboData holds every department. A name is copied across only when no slot holds
                 ' exactly the same text.
-                For gintCounter As Integer = 0 To cboData.Items.Count - 1
-                    Dim gbolMatch As Boolean = False
-                    For gintCounter2 As Integer = 1 To 6
-                        If cboData.Items(gintCounter).Text = ViewState("gbolStaffTracker_OtherDepartments(" & gintCounter2 & ")") Then gbolMatch = True : Exit For
+                For intCounter As Integer = 0 To cboData.Items.Count - 1
+                    Dim bolMatch As Boolean = False
+                    For intCounter2 As Integer = 1 To 6
+                        If cboData.Items(intCounter).Text = ViewState("gbolStaffTracker_OtherDepartments(" & intCounter2 & ")") Then bolMatch = True : Exit For
                     Next
-                    If gbolMatch = False Then cboDepartment.Items.Add(cboData.Items(gintCounter).Text)
+                    If bolMatch = False Then cboDepartment.Items.Add(cboData.Items(intCounter).Text)
                 Next
 
                 ' Disabling both controls keeps btnUpdate_Click from running without a selected
@@ -100,9 +100,9 @@ Public Class wfrmOrderRemoveDepartment
                 'Get list of departments selected
                 Response.Write("<TITLE>Staff Tracker.WEB : Remove Department Tabs (" & Session("username") & ")</TITLE>")
                 ' Only filled slots are listed, in slot order.
-                For gintCounter As Integer = 1 To 6
-                    If ViewState("gbolStaffTracker_OtherDepartments(" & gintCounter & ")") <> "" Then _
-                        cboDepartment.Items.Add(ViewState("gbolStaffTracker_OtherDepartments(" & gintCounter & ")"))
+                For intCounter As Integer = 1 To 6
+                    If ViewState("gbolStaffTracker_OtherDepartments(" & intCounter & ")") <> "" Then _
+                        cboDepartment.Items.Add(ViewState("gbolStaffTracker_OtherDepartments(" & intCounter & ")"))
                 Next
 
                 If cboDepartment.Items.Count = 0 Then
@@ -123,8 +123,8 @@ Public Class wfrmOrderRemoveDepartment
                 msFillcboDepartment()
 
                 'Get list of all departments
-                For gintCounter As Integer = 0 To cboData.Items.Count - 1
-                    cboDepartment.Items.Add(cboData.Items(gintCounter).Text)
+                For intCounter As Integer = 0 To cboData.Items.Count - 1
+                    cboDepartment.Items.Add(cboData.Items(intCounter).Text)
                 Next
 
             End If
@@ -173,19 +173,19 @@ Public Class wfrmOrderRemoveDepartment
 
         ' The slots are read again at click time, so the add and remove below work on the stored
         ' settings.
-        For gintCounter As Integer = 1 To 6
-            If gIniRead("User Settings - " & Session("username"), "OtherDepartments" & gintCounter, ViewState("gbolStaffTracker_OtherDepartments(" & gintCounter & ")")) = 0 Then _
-                ViewState("gbolStaffTracker_OtherDepartments(" & gintCounter & ")") = ""
+        For intCounter As Integer = 1 To 6
+            If gIniRead("User Settings - " & Session("username"), "OtherDepartments" & intCounter, ViewState("gbolStaffTracker_OtherDepartments(" & intCounter & ")")) = 0 Then _
+                ViewState("gbolStaffTracker_OtherDepartments(" & intCounter & ")") = ""
         Next
 
         If Session("taboption") = "add" Then
 
             ' The selection goes into the first empty slot only. For example, with slots 1 and 3
             ' filled it lands in slot 2.
-            For gintCounter As Integer = 1 To 6
-                If ViewState("gbolStaffTracker_OtherDepartments(" & gintCounter & ")") = "" Then
+            For intCounter As Integer = 1 To 6
+                If ViewState("gbolStaffTracker_OtherDepartments(" & intCounter & ")") = "" Then
                     CatItem = cboDepartment.SelectedItem
-                    gIniWrite("User Settings - " & Session("username"), "OtherDepartments" & gintCounter, CatItem.Text)
+                    gIniWrite("User Settings - " & Session("username"), "OtherDepartments" & intCounter, CatItem.Text)
                     Exit For
                 End If
             Next
@@ -194,9 +194,9 @@ Public Class wfrmOrderRemoveDepartment
 
             ' Only the first matching slot is cleared. The other slots keep their positions, so
             ' the gap is reused by the next add.
-            For gintCounter As Integer = 1 To 6
-                If ViewState("gbolStaffTracker_OtherDepartments(" & gintCounter & ")") = cboDepartment.SelectedItem.Text Then
-                    gIniWrite("User Settings - " & Session("username"), "OtherDepartments" & gintCounter, "")
+            For intCounter As Integer = 1 To 6
+                If ViewState("gbolStaffTracker_OtherDepartments(" & intCounter & ")") = cboDepartment.SelectedItem.Text Then
+                    gIniWrite("User Settings - " & Session("username"), "OtherDepartments" & intCounter, "")
                     Exit For
                 End If
             Next

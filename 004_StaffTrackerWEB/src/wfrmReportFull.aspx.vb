@@ -134,13 +134,13 @@ Public Class wfrmReportFull
         Dim strOption(6) As String
         Dim intCount As Integer
         Dim intCount3 As Integer
-        Dim lngDiffInSeconds As Long
+        Dim lngDiffInMinutes As Long
         ' This separator value also marks that no department has been started.
         Dim pstrSeperator As String = Chr(&HFF)
         Dim pstrCurrentDepartment As String = pstrSeperator
         Dim intOption As Integer
         Dim pblnEnd As Boolean = False
-        Dim lngTotalSeconds As Integer
+        Dim lngTotalMinutes As Integer
         Dim blnCountTime As Boolean
         Dim blnFound As Boolean
 
@@ -271,11 +271,11 @@ anotherone:
                                 ' end of the time window. DateDiff uses minutes, so these totals
                                 ' are minutes. For example, Out at 16:30 with a window ending
                                 ' 18:00 adds 90.
-                                lngDiffInSeconds = DateDiff(DateInterval.Minute, TimeValue(Left(strChange(intCount), 16)), TimeValue(tmeTo.SelectedTime))
+                                lngDiffInMinutes = DateDiff(DateInterval.Minute, TimeValue(Left(strChange(intCount), 16)), TimeValue(tmeTo.SelectedTime))
 
-                                lngUserDiff(intCount, intOption) = lngUserDiff(intCount, intOption) + lngDiffInSeconds
+                                lngUserDiff(intCount, intOption) = lngUserDiff(intCount, intOption) + lngDiffInMinutes
 
-                                lngTotalDiff(intOption) = lngTotalDiff(intOption) + lngDiffInSeconds
+                                lngTotalDiff(intOption) = lngTotalDiff(intOption) + lngDiffInMinutes
 
 
                             End If
@@ -301,7 +301,7 @@ anotherone:
 
                         For intCount = 0 To intCount2 - 1
 
-                            lngTotalSeconds = lngUserDiff(intCount, 0) + _
+                            lngTotalMinutes = lngUserDiff(intCount, 0) + _
                                 lngUserDiff(intCount, 1) + _
                                 lngUserDiff(intCount, 2) + _
                                 lngUserDiff(intCount, 3) + _
@@ -319,7 +319,7 @@ anotherone:
                             lngDepartementDiff(6) = lngDepartementDiff(6) + lngUserDiff(intCount, 6)
 
                             'CHECK IF VALID
-                            If lngTotalSeconds > 0 Then
+                            If lngTotalMinutes > 0 Then
 
                                 intCount3 = 0
                                 Do While intCount3 <= 6
@@ -335,7 +335,7 @@ anotherone:
                                     strWhereSQL = Int(lngUserDiff(intCount, intCount3) / 60) & ":" & Format((lngUserDiff(intCount, intCount3) Mod 60), "00")
                                     'REPORT PRINT CATEGORY : TIME : %
 
-                                    Response.Write(mfPad(strOption(intCount3), 15) & "&nbsp;" & mfPad(strWhereSQL, 13) & "&nbsp;" & Format((lngUserDiff(intCount, intCount3) / lngTotalSeconds) * 100, "##0.0") & "%<BR>")
+                                    Response.Write(mfPad(strOption(intCount3), 15) & "&nbsp;" & mfPad(strWhereSQL, 13) & "&nbsp;" & Format((lngUserDiff(intCount, intCount3) / lngTotalMinutes) * 100, "##0.0") & "%<BR>")
                                     intCount3 = intCount3 + 1
                                 Loop
 
@@ -351,7 +351,7 @@ anotherone:
                             Response.Write("</P><P><B>Department : " & Server.HtmlEncode(pstrCurrentDepartment) & " Summary</B></P>")
                         End If
 
-                        lngTotalSeconds = lngDepartementDiff(0) + _
+                        lngTotalMinutes = lngDepartementDiff(0) + _
                             lngDepartementDiff(1) + _
                             lngDepartementDiff(2) + _
                             lngDepartementDiff(3) + _
@@ -360,8 +360,8 @@ anotherone:
                             lngDepartementDiff(6)
                         ' Replacing a zero total with 100 avoids dividing by zero. Every category
                         ' is then zero and shows 0.0%.
-                        If lngTotalSeconds = 0 Then
-                            lngTotalSeconds = 100
+                        If lngTotalMinutes = 0 Then
+                            lngTotalMinutes = 100
                         End If
 
                         intCount3 = 0
@@ -370,7 +370,7 @@ anotherone:
                             Response.Write("<B>" & mfPad(strUserName(intCount), 29) & "</B>&nbsp;")
                             strWhereSQL = Int(lngDepartementDiff(intCount3) / 60) & ":" & Format((lngDepartementDiff(intCount3) Mod 60), "00")
                             'REPORT PRINT CATEGORY : TIME : %
-                            Response.Write(mfPad(strOption(intCount3), 15) & "&nbsp;" & mfPad(strWhereSQL, 13) & "&nbsp;" & Format((lngDepartementDiff(intCount3) / lngTotalSeconds) * 100, "##0.0") & "%<BR>")
+                            Response.Write(mfPad(strOption(intCount3), 15) & "&nbsp;" & mfPad(strWhereSQL, 13) & "&nbsp;" & Format((lngDepartementDiff(intCount3) / lngTotalMinutes) * 100, "##0.0") & "%<BR>")
                             intCount3 = intCount3 + 1
                         Loop
 
@@ -429,7 +429,7 @@ anotherone:
                         If Left(strChange(intCount), 10) = Left(strNextLastChangeBy, 10) Then
                             'UPDATE NEXT STATUS TO OLD STATUS 
 
-                            lngDiffInSeconds = DateDiff(DateInterval.Minute, TimeValue(Left(strChange(intCount), 16)), TimeValue(Left(strNextLastChangeBy, 16)))
+                            lngDiffInMinutes = DateDiff(DateInterval.Minute, TimeValue(Left(strChange(intCount), 16)), TimeValue(Left(strNextLastChangeBy, 16)))
 
 
                             Select Case LCase(strStatus(intCount))
@@ -449,10 +449,10 @@ anotherone:
                                     intOption = 6
                             End Select
 
-                            lngUserDiff(intCount, intOption) = lngUserDiff(intCount, intOption) + lngDiffInSeconds
+                            lngUserDiff(intCount, intOption) = lngUserDiff(intCount, intOption) + lngDiffInMinutes
 
                             'ADD UP OVERALL SUMMARY
-                            lngTotalDiff(intOption) = lngTotalDiff(intOption) + lngDiffInSeconds
+                            lngTotalDiff(intOption) = lngTotalDiff(intOption) + lngDiffInMinutes
 
 
                         Else
@@ -485,12 +485,12 @@ anotherone:
 
                             If blnCountTime = True Then
 
-                                lngDiffInSeconds = DateDiff(DateInterval.Minute, TimeValue(Left(strChange(intCount), 16)), TimeValue(tmeTo.SelectedTime))
+                                lngDiffInMinutes = DateDiff(DateInterval.Minute, TimeValue(Left(strChange(intCount), 16)), TimeValue(tmeTo.SelectedTime))
 
-                                lngUserDiff(intCount, intOption) = lngUserDiff(intCount, intOption) + lngDiffInSeconds
+                                lngUserDiff(intCount, intOption) = lngUserDiff(intCount, intOption) + lngDiffInMinutes
 
                                 'ADD UP OVERALL SUMMARY
-                                lngTotalDiff(intOption) = lngTotalDiff(intOption) + lngDiffInSeconds
+                                lngTotalDiff(intOption) = lngTotalDiff(intOption) + lngDiffInMinutes
 
                             End If
                         End If
@@ -510,7 +510,7 @@ anotherone:
 
 printsummary:
             'PRINT TOTAL SUMMARY
-            lngTotalSeconds = lngTotalDiff(0) + _
+            lngTotalMinutes = lngTotalDiff(0) + _
                 lngTotalDiff(1) + _
                 lngTotalDiff(2) + _
                 lngTotalDiff(3) + _
@@ -519,8 +519,8 @@ printsummary:
                 lngTotalDiff(6)
             ' The same zero guard is applied to the overall totals. With no rows at all, the
             ' summary prints all zeros.
-            If lngTotalSeconds = 0 Then
-                lngTotalSeconds = 100
+            If lngTotalMinutes = 0 Then
+                lngTotalMinutes = 100
             End If
             'REPORT PRINT HEADER
             Response.Write("</p><B>Summary</B><p>")
@@ -529,7 +529,7 @@ printsummary:
             Do While intCount3 <= 6
                 strWhereSQL = Int(lngTotalDiff(intCount3) / 60) & ":" & Format((lngTotalDiff(intCount3) Mod 60), "00")
                 'REPORT PRINT CATEGORY : TIME : %
-                Response.Write(mfPad("", 29) & "&nbsp;" & mfPad(strOption(intCount3), 15) & "&nbsp;" & mfPad(strWhereSQL, 13) & "&nbsp;" & Format((lngTotalDiff(intCount3) / lngTotalSeconds) * 100, "##0.0") & "%<BR>")
+                Response.Write(mfPad("", 29) & "&nbsp;" & mfPad(strOption(intCount3), 15) & "&nbsp;" & mfPad(strWhereSQL, 13) & "&nbsp;" & Format((lngTotalDiff(intCount3) / lngTotalMinutes) * 100, "##0.0") & "%<BR>")
                 intCount3 = intCount3 + 1
             Loop
 
