@@ -20,7 +20,6 @@ Public Class wfrmExit
         Dim nowconnection As OleDb.OleDbConnection
         Dim nowcommand As OleDb.OleDbCommand
         Dim rstRecordSet As OleDb.OleDbDataReader
-        Dim strAns As String
         Dim intHour As Integer
         Dim intIndex As Integer
         Dim strAmPm As String
@@ -55,8 +54,7 @@ Public Class wfrmExit
                     nowcommand.Connection = nowconnection
                     rstRecordSet = nowcommand.ExecuteReader()
                     While rstRecordSet.Read
-                        strAns = getDBFieldString(rstRecordSet, 1)
-                        cboBox.Items.Add(strAns.Trim)
+                        cboBox.Items.Add(getDBFieldString(rstRecordSet, 1).Trim)
                     End While
                     rstRecordSet.Close()
                     nowconnection.Close()
@@ -419,10 +417,8 @@ Public Class wfrmExit
             If Session("exitupdatestatus") <> "yes" Then
                 'If we are locking screen then exit out of Staff Tracker.WEB
                 Dim strFieldValueAns As String
-                Dim strFieldNameAns As String = "ExitURL"
-                Dim strSection As String = "System"
 
-                gIniRead(strSection, strFieldNameAns, strFieldValueAns)
+                gIniRead("System", "ExitURL", strFieldValueAns)
 
                 ' With no ExitURL configured, or when switching user, the session is kept and the
                 ' login page is shown. Otherwise the session is ended and the browser opens

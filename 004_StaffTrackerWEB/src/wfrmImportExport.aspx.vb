@@ -182,7 +182,6 @@ Public Class wfrmImportExport
             Dim rsRecords As OleDb.OleDbDataReader, cmdDBCommand As OleDb.OleDbCommand
             Dim cnDatabase As OleDb.OleDbConnection
             Dim cnDatabaseContFN As OleDb.OleDbConnection
-            Dim cnDatabaseAttFN As OleDb.OleDbConnection
             Dim strRecord As String
             Dim OpId As String
             Dim strSurname As String
@@ -194,7 +193,6 @@ Public Class wfrmImportExport
             Dim intClosePos As Integer
             Dim cmdDBCreateCommand As OleDb.OleDbCommand
             cnDatabaseContFN = New OleDb.OleDbConnection()
-            cnDatabaseAttFN = New OleDb.OleDbConnection()
             cnDatabase = New OleDb.OleDbConnection()
             Try
                 cnDatabase.ConnectionString = gfGetDBConnectionString(gstrDatabaseName)

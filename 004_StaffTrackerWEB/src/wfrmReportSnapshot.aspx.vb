@@ -48,11 +48,9 @@ Public Class wfrmReportSnapshot
         Dim cmdEmployee As System.Data.OleDb.OleDbCommand
         Dim rdrSnapshot As System.Data.OleDb.OleDbDataReader
 
-        Dim cnTemp As System.Data.OleDb.OleDbException
         Dim strLocation As String
         Dim strPhoneExt As String
         Dim strDepartment As String
-        Dim strNameChinese As String
         Dim strName As String
         Dim strDueBack As String
         Dim strComments As String
@@ -93,7 +91,6 @@ Public Class wfrmReportSnapshot
             Return
 
         Catch Excep As System.Data.OleDb.OleDbException
-            cnTemp = Excep
             cnSnapshot.Dispose()
             Session.Add("txtWarn", "Staff Tracker.WEB was unable to continue (E180001)<p>")
             Server.Transfer("wfrmLoadhtmlWarn.aspx", False)

@@ -227,7 +227,6 @@ Public Class wfrmViewGrid
             dcaParams(0) = "True"
             dcaParams(1) = "Refresh"
             dcaParams(2) = "All Staff"
-            Dim c As Integer = CInt(Unit.Pixel((Len(dcaParams(1)) * 7) + 20).Value)
             dcaPickerTableLiv.LoadDataRow(dcaParams, True)
             dcaPickerTableLiv.EndLoadData()
 
@@ -342,14 +341,13 @@ Public Class wfrmViewGrid
 
         ' Force impersonation with TrackerAdmin account
         gfImpersonate(False, "", "", "")
-        Dim a As Integer
         ' ------- MAIN SETTINGS
         ' Default sort column
-        a = gIniRead("User Settings - " & strCurrentOpId, "DefaultSortColumn", ViewState("gbolStaffTracker_DefaultSortColumn"))
+        gIniRead("User Settings - " & strCurrentOpId, "DefaultSortColumn", ViewState("gbolStaffTracker_DefaultSortColumn"))
         ' Default time display
-        a = gIniRead("User Settings - " & strCurrentOpId, "DefaultTimeDisplay", ViewState("gbolStaffTracker_DefaultTimeDisplay"))
+        gIniRead("User Settings - " & strCurrentOpId, "DefaultTimeDisplay", ViewState("gbolStaffTracker_DefaultTimeDisplay"))
         ' Refresh rate
-        a = gIniRead("User Settings - " & strCurrentOpId, "RefreshRate", ViewState("gbolStaffTracker_RefreshRate"))
+        gIniRead("User Settings - " & strCurrentOpId, "RefreshRate", ViewState("gbolStaffTracker_RefreshRate"))
         Dim strRefresh As String
         Select Case ViewState("gbolStaffTracker_RefreshRate")
             Case 0
@@ -367,13 +365,13 @@ Public Class wfrmViewGrid
         End Select
         ViewState("gbolStaffTracker_RefreshRateFull") = Trim(strRefresh)
         ' Startup state (minimised?)
-        a = gIniRead("User Settings - " & strCurrentOpId, "MinStartup", ViewState("gbolStaffTracker_MinStartup"))
+        gIniRead("User Settings - " & strCurrentOpId, "MinStartup", ViewState("gbolStaffTracker_MinStartup"))
         ' Grid size
-        a = gIniRead("User Settings - " & strCurrentOpId, "GridSize", ViewState("gbolStaffTracker_GridSize"))
+        gIniRead("User Settings - " & strCurrentOpId, "GridSize", ViewState("gbolStaffTracker_GridSize"))
         ' Default department
-        a = gIniRead("User Settings - " & strCurrentOpId, "DefaultDepartment", ViewState("gbolStaffTracker_DefaultDepartment"))
+        gIniRead("User Settings - " & strCurrentOpId, "DefaultDepartment", ViewState("gbolStaffTracker_DefaultDepartment"))
         ' View phone exts
-        a = gIniRead("User Settings - " & strCurrentOpId, "ViewPhoneExt", ViewState("gbolStaffTracker_ViewPhoneExt"))
+        gIniRead("User Settings - " & strCurrentOpId, "ViewPhoneExt", ViewState("gbolStaffTracker_ViewPhoneExt"))
 
     End Sub
     Public Sub msExitNow()
@@ -409,9 +407,8 @@ L0:
     End Function
  
     Private Sub MenuLink1_ServerClick(ByVal sender As Object, ByVal e As GarsaVia.Web.UI.SmartLinks.LinkEventArgs) Handles MenuLink1.ServerClick
-        Dim strLink As String = e.Link.Target
 
-        Select Case strLink
+        Select Case e.Link.Target
 
             Case "fileQuit"
                 msExitNow()
