@@ -111,10 +111,10 @@ Public Class wfrmSendMessage
                         "(dteWhen, strNameTo, strNameFrom, strMessage, strReturnNo) " & _
                 "VALUES (#" & Format(Now(), "MM/dd/yyyy HH:mm:ss") & "#, ?, ?, ?, ?)" _
                 , Me.OleDbConnection1)
-            oCmd.Parameters.AddWithValue("@strNameTo", Convert.ToString(Me.cboUser.SelectedValue))
+            oCmd.Parameters.AddWithValue("@strNameTo", Me.cboUser.SelectedValue)
             oCmd.Parameters.AddWithValue("@strNameFrom", Convert.ToString(Session("userfullname")))
-            oCmd.Parameters.AddWithValue("@strMessage", Convert.ToString(Me.txtMessage.Text))
-            oCmd.Parameters.AddWithValue("@strReturnNo", Convert.ToString(Me.txtContact.Text))
+            oCmd.Parameters.AddWithValue("@strMessage", Me.txtMessage.Text)
+            oCmd.Parameters.AddWithValue("@strReturnNo", Me.txtContact.Text)
 
             'write the record to the database
             oCmd.ExecuteNonQuery()

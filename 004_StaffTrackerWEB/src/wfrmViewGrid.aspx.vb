@@ -394,7 +394,7 @@ Public Class wfrmViewGrid
         Dim dt As Date
         mfGetDueBack = ""
         If strDueBack = "" Then Exit Function
-        dt = CType(TimeValue(CStr(strDueBack)), Date)
+        dt = TimeValue(CStr(strDueBack))
         dt = dt.AddDays(7)
         dt = dt.AddMinutes(CType(ViewState("TIMEZONE_DIF"), Double))
 
