@@ -129,12 +129,12 @@ Public Class wfrmExit
                             optButton1.Checked = True
                             txtDueBack.SelectedIndex = intGuessDueBack()
                             txtComments.Text = ""
-                            msUpdateUserStatus(1)
+                            msUpdateUserStatus(conOUT)
                         Case "Gone for Day"
                             optButton4.Checked = True
                             txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
                             txtComments.Text = ""
-                            msUpdateUserStatus(4)
+                            msUpdateUserStatus(conGONE)
                     End Select
                 End If
             End If
@@ -187,21 +187,21 @@ Public Class wfrmExit
     Private Sub optButton0_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optButton0.CheckedChanged
         txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
         txtComments.Text = ""
-        msUpdateUserStatus(0)
+        msUpdateUserStatus(conIN)
     End Sub
 
     Private Sub optButton1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optButton1.CheckedChanged
         ' Out
         txtDueBack.SelectedIndex = intGuessDueBack()
         txtComments.Text = ""
-        msUpdateUserStatus(1)
+        msUpdateUserStatus(conOUT)
     End Sub
 
     Private Sub optButton2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optButton2.CheckedChanged
         ' Meeting
         txtDueBack.SelectedIndex = intGuessDueBack()
         txtComments.Text = ""
-        msUpdateUserStatus(2)
+        msUpdateUserStatus(conMEETING)
 
     End Sub
 
@@ -209,21 +209,21 @@ Public Class wfrmExit
         ' DND
         txtDueBack.SelectedIndex = intGuessDueBack()
         txtComments.Text = ""
-        msUpdateUserStatus(3)
+        msUpdateUserStatus(conDONOTDISTURB)
     End Sub
 
     Private Sub optButton4_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optButton4.CheckedChanged
         'Gone for day
         txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
         txtComments.Text = ""
-        msUpdateUserStatus(4)
+        msUpdateUserStatus(conGONE)
     End Sub
 
     Private Sub optButton5_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optButton5.CheckedChanged
         ' Other
         txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
         txtComments.Text = ""
-        msUpdateUserStatus(5)
+        msUpdateUserStatus(conOTHER)
     End Sub
 
 
@@ -246,20 +246,20 @@ Public Class wfrmExit
         ' If no option has been chosen, no case matches and exit_userstatus keeps whatever an
         ' earlier request stored.
         Select Case varUpdateStatus
-            Case 0
+            Case conIN
                 Session("exit_userstatus") = "In"
                 ' "In" carries no due-back time, so the selection is forced to the empty entry.
                 ' strDueBack and strF1 are then written empty.
                 txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
-            Case 1
+            Case conOUT
                 Session("exit_userstatus") = "Out"
-            Case 2
+            Case conMEETING
                 Session("exit_userstatus") = "Meeting"
-            Case 3
+            Case conDONOTDISTURB
                 Session("exit_userstatus") = "Do Not Disturb"
-            Case 4
+            Case conGONE
                 Session("exit_userstatus") = "Gone for Day"
-            Case 5
+            Case conOTHER
                 ' For the "Other" state, the chosen reason text itself becomes the status.
                 Session("exit_userstatus") = cboBox.Items(cboBox.SelectedIndex).Text
         End Select
@@ -450,17 +450,17 @@ Public Class wfrmExit
 
         'Force change event to save time/comments so that a flag set in change events is reset
         If optButton0.Checked Then
-            msUpdateUserStatus(0)
+            msUpdateUserStatus(conIN)
         ElseIf optButton1.Checked Then
-            msUpdateUserStatus(1)
+            msUpdateUserStatus(conOUT)
         ElseIf optButton2.Checked Then
-            msUpdateUserStatus(2)
+            msUpdateUserStatus(conMEETING)
         ElseIf optButton3.Checked Then
-            msUpdateUserStatus(3)
+            msUpdateUserStatus(conDONOTDISTURB)
         ElseIf optButton4.Checked Then
-            msUpdateUserStatus(4)
+            msUpdateUserStatus(conGONE)
         ElseIf optButton5.Checked Then
-            msUpdateUserStatus(5)
+            msUpdateUserStatus(conOTHER)
         End If
     End Sub
 
@@ -470,17 +470,17 @@ Public Class wfrmExit
     ''' </summary>
     Private Sub txtComments_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtComments.TextChanged
         If optButton0.Checked Then
-            msUpdateUserStatus(0)
+            msUpdateUserStatus(conIN)
         ElseIf optButton1.Checked Then
-            msUpdateUserStatus(1)
+            msUpdateUserStatus(conOUT)
         ElseIf optButton2.Checked Then
-            msUpdateUserStatus(2)
+            msUpdateUserStatus(conMEETING)
         ElseIf optButton3.Checked Then
-            msUpdateUserStatus(3)
+            msUpdateUserStatus(conDONOTDISTURB)
         ElseIf optButton4.Checked Then
-            msUpdateUserStatus(4)
+            msUpdateUserStatus(conGONE)
         ElseIf optButton5.Checked Then
-            msUpdateUserStatus(5)
+            msUpdateUserStatus(conOTHER)
         End If
     End Sub
 
@@ -495,19 +495,19 @@ Public Class wfrmExit
         Session("exit_userstateno") = intStatus
         'Grey out parms
 
-        If intStatus = 5 Then
+        If intStatus = conOTHER Then
             ' The reason list is only usable for the Other state.
             cboBox.Enabled = True
         Else
             cboBox.Enabled = False
         End If
 
-        If intStatus = 0 Or intStatus = 5 Or intStatus = 4 Then
+        If intStatus = conIN Or intStatus = conOTHER Or intStatus = conGONE Then
             'Note footer does not need to be set here
             lblWarn.Visible = False
             btnUpdate.Enabled = True
 
-        ElseIf txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1 And intStatus <> 0 And intStatus <> 5 And intStatus <> 4 Then
+        ElseIf txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1 And intStatus <> conIN And intStatus <> conOTHER And intStatus <> conGONE Then
             lblWarn.Visible = True
             btnUpdate.Enabled = False
         Else

@@ -152,8 +152,8 @@ Public Class wfrmMainMenu
 			ViewState("userstatus") = "In"
 
 			'default state to In
-			Session("userstateno") = CShort(0)
-			ViewState("userstateno") = CShort(0)
+			Session("userstateno") = conIN
+			ViewState("userstateno") = conIN
 			Session("userdueback") = 0
 			Session("usercomments") = ""
 			optButton0.Checked = True
@@ -260,15 +260,15 @@ Public Class wfrmMainMenu
 				If Session("userstateno") Then
 					ViewState("userstateno") = Session("userstateno")
 					Select Case ViewState("userstateno")
-						Case 0 : optButton0.Checked = True
-						Case 1 : optButton1.Checked = True
-						Case 2 : optButton2.Checked = True
-						Case 3 : optButton3.Checked = True
-						Case 4 : optButton4.Checked = True
-						Case 5 : optButton5.Checked = True
+						Case conIN : optButton0.Checked = True
+						Case conOUT : optButton1.Checked = True
+						Case conMEETING : optButton2.Checked = True
+						Case conDONOTDISTURB : optButton3.Checked = True
+						Case conGONE : optButton4.Checked = True
+						Case conOTHER : optButton5.Checked = True
 					End Select
 				Else
-					ViewState("userstateno") = CShort(0)
+					ViewState("userstateno") = conIN
 					optButton0.Checked = True
 				End If
 
@@ -403,17 +403,17 @@ Public Class wfrmMainMenu
 
 	Private Sub btnUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpdate.Click
 		If optButton0.Checked = True Then
-			msUpdateUserStatus(0)
+			msUpdateUserStatus(conIN)
 		ElseIf optButton1.Checked = True Then
-			msUpdateUserStatus(1)
+			msUpdateUserStatus(conOUT)
 		ElseIf optButton2.Checked = True Then
-			msUpdateUserStatus(2)
+			msUpdateUserStatus(conMEETING)
 		ElseIf optButton3.Checked = True Then
-			msUpdateUserStatus(3)
+			msUpdateUserStatus(conDONOTDISTURB)
 		ElseIf optButton4.Checked = True Then
-			msUpdateUserStatus(4)
+			msUpdateUserStatus(conGONE)
 		ElseIf optButton5.Checked = True Then
-			msUpdateUserStatus(5)
+			msUpdateUserStatus(conOTHER)
 		End If
 	End Sub
 
@@ -757,7 +757,7 @@ Public Class wfrmMainMenu
 		' States 1 to 3 (Out, Meeting, Do Not Disturb) must have a due-back. If the blank last
 		' entry is selected, the warning is shown and nothing is saved or audited. In, Other, Gone
 		' for Day and Logged Out may be saved without one.
-		If txtDueBack.SelectedIndex = (txtDueBack.Items.Count - 1) And intStatus <> 0 And intStatus <> 5 And intStatus <> 4 And intStatus <> 6 Then
+		If txtDueBack.SelectedIndex = (txtDueBack.Items.Count - 1) And intStatus <> conIN And intStatus <> conOTHER And intStatus <> conGONE And intStatus <> conLOGGEDOUT Then
 			'<show warning>
 			lblWarn.Visible = True
 			Exit Sub
@@ -774,20 +774,20 @@ Public Class wfrmMainMenu
 		' Logout
 
 		Select Case intStatus
-			Case 0
+			Case conIN
 				ViewState("userstatus") = "In"
-			Case 1
+			Case conOUT
 				ViewState("userstatus") = "Out"
-			Case 2
+			Case conMEETING
 				ViewState("userstatus") = "Meeting"
-			Case 3
+			Case conDONOTDISTURB
 				ViewState("userstatus") = "Do Not Disturb"
-			Case 4
+			Case conGONE
 				ViewState("userstatus") = "Gone for Day"
-			Case 5
+			Case conOTHER
 				cboBox.Enabled = True
 				ViewState("userstatus") = cboBox.Items(cboBox.SelectedIndex).Text
-			Case 6
+			Case conLOGGEDOUT
 				ViewState("userstatus") = "Logged Out"
 		End Select
 
@@ -1266,12 +1266,12 @@ GenericError:
 		' The blank entry is selected before saving, so In is stored with no due-back.
 		txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
 		txtComments.Text = ""
-		msUpdateUserStatus(0)
+		msUpdateUserStatus(conIN)
 	End Sub
 
 	Private Sub optButton1_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles optButton1.CheckedChanged
 		txtComments.Text = ""
-		msUpdateUserStatus(1)
+		msUpdateUserStatus(conOUT)
 		' The status is saved before the guess. With the blank due-back still selected, states 1
 		' to 3 stop at the warning in msUpdateUserStatus. The guessed slot is then only filled in
 		' for the user to confirm with Update.
@@ -1280,13 +1280,13 @@ GenericError:
 
 	Private Sub optButton2_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles optButton2.CheckedChanged
 		txtComments.Text = ""
-		msUpdateUserStatus(2)
+		msUpdateUserStatus(conMEETING)
 		txtDueBack.SelectedIndex = intGuessDueBack()
 	End Sub
 
 	Private Sub optButton3_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles optButton3.CheckedChanged
 		txtComments.Text = ""
-		msUpdateUserStatus(3)
+		msUpdateUserStatus(conDONOTDISTURB)
 		txtDueBack.SelectedIndex = intGuessDueBack()
 	End Sub
 
@@ -1295,7 +1295,7 @@ GenericError:
 		' again every second until the user logs out.
 		Dim ExitURL As String
 		txtComments.Text = ""
-		msUpdateUserStatus(4)
+		msUpdateUserStatus(conGONE)
 		gIniRead("System", "ExitURL", ExitURL)
 		If ExitURL = "" Then
 			ExitURL = "wfrmLoadLogin.aspx"
@@ -1317,7 +1317,7 @@ GenericError:
 
 	Private Sub optButton5_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles optButton5.CheckedChanged
 		txtComments.Text = ""
-		msUpdateUserStatus(5)
+		msUpdateUserStatus(conOTHER)
 	End Sub
 
 	Public Function mfGetLocation(ByVal strLoc As String) As String
@@ -1384,7 +1384,7 @@ GenericError:
 					' State 6 is exempt from the due-back warning. With the blank entry selected,
 					' Logged Out is saved with no due-back before the exit script is written.
 					txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
-					msUpdateUserStatus(6)
+					msUpdateUserStatus(conLOGGEDOUT)
 					msExitNow()
 				End If
 			Case "fileConnectOtherSite"
@@ -1438,7 +1438,7 @@ GenericError:
 						"height=' + xheight + ' width=' + xwidth + ' top=' + xtop + ' left=' + xleft, false);window.opener = self;window.close();</script>")
 				Else
 					txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
-					msUpdateUserStatus(6)
+					msUpdateUserStatus(conLOGGEDOUT)
 					msExitNow()
 				End If
 			Case "usersNotifyWhenIn"
