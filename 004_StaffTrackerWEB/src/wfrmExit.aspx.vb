@@ -327,7 +327,7 @@ Public Class wfrmExit
                     If Not strF1Value Is Nothing Then
                         nowcommand.Parameters.Add("@strF1", strF1Value)
                     End If
-                    nowcommand.Parameters.Add("@strLastChangeBy", Format(Now, "yyyy/MM/dd HH:mm:ss") & " by " & Session("username") & " (" & Request.UserHostAddress & ")")
+                    nowcommand.Parameters.Add("@strLastChangeBy", Format(Now, conDATEFORMAT) & " by " & Session("username") & " (" & Request.UserHostAddress & ")")
                     nowcommand.Parameters.Add("@strComments", txtComments.Text & "")
                     nowcommand.Parameters.Add("@strF2", strUserID & "")
                     If nowcommand.ExecuteNonQuery() = 0 And bolFlag = False Then
@@ -336,7 +336,7 @@ Public Class wfrmExit
                         nowinsert.Parameters.Add("@strLocation", Session("exit_userstatus") & "")
                         nowinsert.Parameters.Add("@strName", cboUser.SelectedItem.Text & "")
                         ' The UPDATE on the next pass overwrites this "by System" stamp.
-                        nowinsert.Parameters.Add("@strLastChangeBy", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), "yyyy/MM/dd HH:mm:ss") & " by System")
+                        nowinsert.Parameters.Add("@strLastChangeBy", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), conDATEFORMAT) & " by System")
                         nowinsert.Parameters.Add("@strF2", strUserID & "")
                         ' If the insert did not add exactly one row, the UPDATE is not retried.
                         If nowinsert.ExecuteNonQuery() <> 1 Then
@@ -369,7 +369,7 @@ Public Class wfrmExit
             ' userdueback holds the index as picked, not the template index.
             Session("userdueback") = txtDueBack.SelectedIndex
             Session("usercomments") = txtComments.Text
-            Session("userlastprompt") = Format(Now, "yyyy/MM/dd HH:mm:ss")
+            Session("userlastprompt") = Format(Now, conDATEFORMAT)
 
             Try
                 'Update the exit_username                                                     
@@ -393,7 +393,7 @@ Public Class wfrmExit
                 If Not strF1Value Is Nothing Then
                     nowcommand.Parameters.Add("@strF1", strF1Value)
                 End If
-                nowcommand.Parameters.Add("@strLastChangeBy", Format(Now, "yyyy/MM/dd HH:mm:ss") & " by " & Session("username") & " (" & Request.UserHostAddress & ")")
+                nowcommand.Parameters.Add("@strLastChangeBy", Format(Now, conDATEFORMAT) & " by " & Session("username") & " (" & Request.UserHostAddress & ")")
                 nowcommand.Parameters.Add("@strComments", txtComments.Text & "")
                 ' exit_username was copied from username in Page_Init.
                 nowcommand.Parameters.Add("@strF2", Session("exit_username") & "")
@@ -442,7 +442,7 @@ Public Class wfrmExit
         txtDueBack.Items(txtDueBack.SelectedIndex).Text <> "Other" Then
             ' TimeValue compares time of day only. A slot earlier than the current server time is
             ' replaced by the guessed due-back slot.
-            If TimeValue(Format(Now, "yyyy/MM/dd HH:mm:ss")) > TimeValue(txtDueBack.Items(txtDueBack.SelectedIndex).Text) Then
+            If TimeValue(Format(Now, conDATEFORMAT)) > TimeValue(txtDueBack.Items(txtDueBack.SelectedIndex).Text) Then
                 Beep()
                 txtDueBack.SelectedIndex = intGuessDueBack()
             End If
@@ -591,7 +591,7 @@ Public Class wfrmExit
             cmd = New OleDb.OleDbCommand("INSERT INTO tblAudit ([strName], [strLocation], [strLastChangeBy]) VALUES (?, ?, ?)", OleConn)
             cmd.Parameters.Add("@strName", strUsersName & "")
             cmd.Parameters.Add("@strLocation", strOpt & "")
-            cmd.Parameters.Add("@strLastChangeBy", Format(Now(), "yyyy/MM/dd HH:mm:ss") & " by " & Trim(strBy) & " (" & Request.UserHostAddress & ")")
+            cmd.Parameters.Add("@strLastChangeBy", Format(Now(), conDATEFORMAT) & " by " & Trim(strBy) & " (" & Request.UserHostAddress & ")")
             cmd.ExecuteNonQuery()
         End If
         Exit Sub

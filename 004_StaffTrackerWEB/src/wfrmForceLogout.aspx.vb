@@ -70,7 +70,7 @@ Public Class wfrmForceLogout
                         OleConn3.ConnectionString = gfGetDBConnectionString(ContFN)
                         OleConn3.Open()
                         OleDComm2 = New OleDbCommand("UPDATE tblLocation SET strLocation = 'Logged Out', strLastChangeBy=?, strComments = '' WHERE strF2=?", OleConn3)
-                        OleDComm2.Parameters.Add(New OleDbParameter("?", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), "yyyy/MM/dd HH:mm:ss") & " by " & Convert.ToString(Session("username")) & " (" & Request.UserHostAddress & ")"))
+                        OleDComm2.Parameters.Add(New OleDbParameter("?", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), conDATEFORMAT) & " by " & Convert.ToString(Session("username")) & " (" & Request.UserHostAddress & ")"))
                         OleDComm2.Parameters.Add(New OleDbParameter("?", getDBFieldString(OleDRead1, 0).Trim))
                         OleDComm2.ExecuteNonQuery()
                         msUpdateAudit("Logged Out", Session("username"), getDBFieldString(OleDRead2, 1).Trim, True, OleConn3)
@@ -101,7 +101,7 @@ Public Class wfrmForceLogout
             Dim newAudit As New OleDbCommand("INSERT INTO tblAudit ([strName], [strLocation], [strLastChangeBy]) VALUES (?, ?, ?)", OleConn)
             newAudit.Parameters.Add(New OleDbParameter("?", strUsersName))
             newAudit.Parameters.Add(New OleDbParameter("?", strOpt))
-            newAudit.Parameters.Add(New OleDbParameter("?", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), "yyyy/MM/dd HH:mm:ss") & " by " & Trim(strBy) & " (" & Request.UserHostAddress & ")"))
+            newAudit.Parameters.Add(New OleDbParameter("?", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), conDATEFORMAT) & " by " & Trim(strBy) & " (" & Request.UserHostAddress & ")"))
             newAudit.ExecuteNonQuery()
         End If
         Exit Sub

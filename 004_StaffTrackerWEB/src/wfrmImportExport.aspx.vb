@@ -248,7 +248,7 @@ Public Class wfrmImportExport
                                 cmdDBCreateCommand.ExecuteNonQuery()
 
                                 'Staff Tracker.MDB  
-                                cmdDBCreateCommand = New OleDb.OleDbCommand("UPDATE tblLocation SET [strLocation]='Unknown', [strName]=?, [strPhone]=?, [strPhoneExt]=?, [strLastChangeBy] = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & " by System' WHERE [strF2]=?", cnDatabaseContFN)
+                                cmdDBCreateCommand = New OleDb.OleDbCommand("UPDATE tblLocation SET [strLocation]='Unknown', [strName]=?, [strPhone]=?, [strPhoneExt]=?, [strLastChangeBy] = '" & Format(Now, conDATEFORMAT) & " by System' WHERE [strF2]=?", cnDatabaseContFN)
                                 cmdDBCreateCommand.Parameters.Add("@Name", OleDb.OleDbType.VarWChar).Value = Trim(strFirstname) & " " & Trim(strSurname)
                                 cmdDBCreateCommand.Parameters.Add("@Phone", OleDb.OleDbType.VarWChar).Value = Trim(strPhone)
                                 cmdDBCreateCommand.Parameters.Add("@PhoneExt", OleDb.OleDbType.VarWChar).Value = Trim(strPhoneExt)
@@ -271,7 +271,7 @@ Public Class wfrmImportExport
                             cmdDBInsertCommand.ExecuteNonQuery()
 
                             'Staff Tracker.MDB
-                            cmdDBInsertCommand = New OleDb.OleDbCommand("INSERT INTO tblLocation ([strLocation], [strName], [strPhone], [strPhoneExt], [strLastChangeBy], [strComments], [strF2]) VALUES ('Unknown', ?, ?, ?, '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & " by System', 'New record', ?)", cnDatabaseContFN)
+                            cmdDBInsertCommand = New OleDb.OleDbCommand("INSERT INTO tblLocation ([strLocation], [strName], [strPhone], [strPhoneExt], [strLastChangeBy], [strComments], [strF2]) VALUES ('Unknown', ?, ?, ?, '" & Format(Now, conDATEFORMAT) & " by System', 'New record', ?)", cnDatabaseContFN)
                             cmdDBInsertCommand.Parameters.Add("@Name", OleDb.OleDbType.VarWChar).Value = Trim(strFirstname) & " " & Trim(strSurname)
                             cmdDBInsertCommand.Parameters.Add("@Phone", OleDb.OleDbType.VarWChar).Value = Trim(strPhone)
                             cmdDBInsertCommand.Parameters.Add("@PhoneExt", OleDb.OleDbType.VarWChar).Value = Trim(strPhoneExt)

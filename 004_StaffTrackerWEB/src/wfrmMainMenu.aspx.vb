@@ -159,7 +159,7 @@ Public Class wfrmMainMenu
 			optButton0.Checked = True
 
 			' Stored as yyyy/MM/dd HH:mm:ss so that DateDiff at 358 can parse it back.
-			Session("userlastprompt") = Format(Now, "yyyy/MM/dd HH:mm:ss")
+			Session("userlastprompt") = Format(Now, conDATEFORMAT)
 			Session("loggingin") = "false"
 
 			For i = 0 To 5
@@ -232,7 +232,7 @@ Public Class wfrmMainMenu
 			txtDueBack.Items.Add("")
 			txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
 
-			Session("userlastprompt") = Format(Now, "yyyy/MM/dd HH:mm:ss")
+			Session("userlastprompt") = Format(Now, conDATEFORMAT)
 
 			ViewState("userother") = ""
 
@@ -280,7 +280,7 @@ Public Class wfrmMainMenu
 				End If
 
 				If Session("userlastprompt") = "" Then
-					Session("userlastprompt") = Format(Now, "yyyy/MM/dd HH:mm:ss")
+					Session("userlastprompt") = Format(Now, conDATEFORMAT)
 				End If
 			End If
 
@@ -374,7 +374,7 @@ Public Class wfrmMainMenu
 		If gintPromptDelay <> 0 Then
 			'msPromptExit =============================='
 			If ViewState("userstatus") = "In" Then
-				If DateDiff("n", Session("userlastprompt"), Format(Now, "yyyy/MM/dd HH:mm:ss")) >= (gintPromptDelay * 60) Then
+				If DateDiff("n", Session("userlastprompt"), Format(Now, conDATEFORMAT)) >= (gintPromptDelay * 60) Then
 					bolNotify = True
 				End If
 			Else
@@ -420,7 +420,7 @@ Public Class wfrmMainMenu
 	Private Sub txtDueBack_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtDueBack.SelectedIndexChanged
 		If txtDueBack.Items(txtDueBack.SelectedIndex).Text <> "" And txtDueBack.Items(txtDueBack.SelectedIndex).Text <> "Other" Then
 			' This compares the chosen slot with the user's clock, the server's plus TIMEZONE_DIF.
-			If (TimeValue(Format(Now.AddMinutes(Session("TIMEZONE_DIF")), "yyyy/MM/dd HH:mm:ss")) > TimeValue(txtDueBack.Items(txtDueBack.SelectedIndex).Text)) Then
+			If (TimeValue(Format(Now.AddMinutes(Session("TIMEZONE_DIF")), conDATEFORMAT)) > TimeValue(txtDueBack.Items(txtDueBack.SelectedIndex).Text)) Then
 				Beep()
 				' The selection must be set to the blank entry first, because intGuessDueBack only
 				' guesses when the selected value is empty. Otherwise it would return the past
@@ -851,7 +851,7 @@ Public Class wfrmMainMenu
 			OleOrder.Parameters.Add(New OleDbParameter("@f1", strF1Value))
 			' The change stamp uses the user's local time (server time plus TIMEZONE_DIF),
 			' followed by the user name and client address.
-			OleOrder.Parameters.Add(New OleDbParameter("@changeby", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), "yyyy/MM/dd HH:mm:ss") & " by " & Session("username") & " (" & Request.UserHostAddress & ")"))
+			OleOrder.Parameters.Add(New OleDbParameter("@changeby", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), conDATEFORMAT) & " by " & Session("username") & " (" & Request.UserHostAddress & ")"))
 			OleOrder.Parameters.Add(New OleDbParameter("@comments", txtComments.Text))
 			OleOrder.Parameters.Add(New OleDbParameter("@f2", Session("username") & ""))
 			OleOrder.Parameters.Add(New OleDbParameter("@wheref2", Session("username") & ""))
@@ -945,7 +945,7 @@ Public Class wfrmMainMenu
 				OleLocation.Parameters.Add(New OleDbParameter("@location", ViewState("userstatus") & ""))
 				OleLocation.Parameters.Add(New OleDbParameter("@name", Session("userfullname") & ""))
 				OleLocation.Parameters.Add(New OleDbParameter("@phone", ViewState("userphone") & ""))
-				OleLocation.Parameters.Add(New OleDbParameter("@changeby", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), "yyyy/MM/dd HH:mm:ss") & " by System"))
+				OleLocation.Parameters.Add(New OleDbParameter("@changeby", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), conDATEFORMAT) & " by System"))
 				OleLocation.Parameters.Add(New OleDbParameter("@f2", Session("username") & ""))
 				OleLocation.Parameters.Add(New OleDbParameter("@phoneext", ViewState("userdepartment") & ""))
 				OleLocation.ExecuteNonQuery()
@@ -1028,7 +1028,7 @@ Public Class wfrmMainMenu
 			Dim OleOrder As OleDbCommand = New OleDbCommand("INSERT INTO tblAudit ([strName], [strLocation], [strLastChangeBy]) VALUES (?, ?, ?)", OleConn)
 			OleOrder.Parameters.Add(New OleDbParameter("@name", strUsersName & ""))
 			OleOrder.Parameters.Add(New OleDbParameter("@location", strOpt & ""))
-			OleOrder.Parameters.Add(New OleDbParameter("@changeby", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), "yyyy/MM/dd HH:mm:ss") & " by " & Trim(strBy) & " (" & Request.UserHostAddress & ")"))
+			OleOrder.Parameters.Add(New OleDbParameter("@changeby", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), conDATEFORMAT) & " by " & Trim(strBy) & " (" & Request.UserHostAddress & ")"))
 			OleOrder.ExecuteNonQuery()
 		End If
 		Exit Sub

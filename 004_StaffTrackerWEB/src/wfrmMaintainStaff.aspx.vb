@@ -268,7 +268,7 @@ Public Class wfrmMaintainStaff
                             cmdCreateRecord.Parameters.Add(New OleDbParameter("@Name", Trim(txtFirstName.Text) & " " & Trim(txtLastName.Text)))
                             cmdCreateRecord.Parameters.Add(New OleDbParameter("@Phone", strDepartment))
                             cmdCreateRecord.Parameters.Add(New OleDbParameter("@PhoneExt", Trim(txtPhone.Text)))
-                            cmdCreateRecord.Parameters.Add(New OleDbParameter("@LastChangeBy", Format(Now, "yyyy/MM/dd HH:mm:ss") & " by System"))
+                            cmdCreateRecord.Parameters.Add(New OleDbParameter("@LastChangeBy", Format(Now, conDATEFORMAT) & " by System"))
                             cmdCreateRecord.Parameters.Add(New OleDbParameter("@F2", txtStaffID.Text))
                             cmdCreateRecord.ExecuteNonQuery()
                             OleDbConnection1.Dispose()
