@@ -136,7 +136,7 @@ Public Class wfrmMainMenu
 		Dim strAutoConnect As String
 		Dim strExternalSiteTitle As String = ""
 
-		' With buffering on, the Flush at 353 sends the title and refresh timer before any later
+		' With buffering on, the Flush sends the title and refresh timer before any later
 		' script output. NoCache makes each refresh run the page again.
 		Response.BufferOutput = True
 		Response.Cache.SetCacheability(HttpCacheability.NoCache)
@@ -158,7 +158,7 @@ Public Class wfrmMainMenu
 			Session("usercomments") = ""
 			optButton0.Checked = True
 
-			' Stored as yyyy/MM/dd HH:mm:ss so that DateDiff at 358 can parse it back.
+			' Stored as yyyy/MM/dd HH:mm:ss so that DateDiff can parse it back.
 			Session("userlastprompt") = Format(Now, conDATEFORMAT)
 			Session("loggingin") = "false"
 
@@ -549,13 +549,13 @@ Public Class wfrmMainMenu
 			comNotify.Parameters.Add(New OleDbParameter("@staffid", Session("username") & ""))
 			rsNotify = comNotify.ExecuteReader
 			While rsNotify.Read
-				' A "notify_" flag is set per staff ID elsewhere. Clearing it at 541 once that
+				' A "notify_" flag is set per staff ID elsewhere. Clearing it once that
 				' person shows as In means each arrival is announced only once.
 				If Session("notify_" & getDBFieldString(rsNotify, 0)) Then
 					If strW <> "" Then
 						strW = strW & ", "
 					End If
-					' Builds one ? per flagged colleague. Parameters are added at 533 in the same
+					' Builds one ? per flagged colleague. Parameters are added in the same
 					' order as colNotify.
 					strW = strW & "?"
 					colNotify.Add(getDBFieldString(rsNotify, 0).Trim)
@@ -938,7 +938,7 @@ Public Class wfrmMainMenu
 				rsFind.Close()
 
 				' tblStaff [Phone Number] goes into strPhone and [Position] into strPhoneExt. The
-				' department filter at 437 and the "Location" sort both use strPhone.
+				' department filter and the "Location" sort both use strPhone.
 				Dim OleLocation As OleDbCommand = New OleDbCommand("INSERT INTO tblLocation " & _
 					"([strLocation], [strName], [strPhone], [strLastChangeBy], strF2, [strPhoneExt]) VALUES " & _
 					"(?, ?, ?, ?, ?, ?)", OleDbConnection1)
@@ -1054,7 +1054,7 @@ GenericError:
 		ViewState("currentsort") = strName
 
 		' Header "Phone" sorts on strPhoneExt and "Location" on strPhone, the same mapping as the
-		' default sort at 309. A name not listed leaves strSortColumn empty. The resulting " ASC"
+		' default sort. A name not listed leaves strSortColumn empty. The resulting " ASC"
 		' or " DESC" is then rejected by mfOrderClause and replaced by a name sort.
 		Select Case (strName)
 			Case "Status"
@@ -1352,7 +1352,7 @@ GenericError:
 			' offset to it would go below the smallest Date and fail. Adding 7 days first leaves
 			' room for that, and only the time part is formatted.
 			tmpTime = tmpTime.AddDays(7)
-			' Due-back is stored in server time at 723, so the user's offset is added back here
+			' Due-back is stored in server time, so the user's offset is added back here
 			' for display.
 			tmpTime = tmpTime.AddMinutes(Session("TIMEZONE_DIF"))
 
