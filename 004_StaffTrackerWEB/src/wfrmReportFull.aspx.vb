@@ -129,15 +129,15 @@ Public Class wfrmReportFull
         Dim strStatus(9999) As String
         Dim strChange(9999) As String
         Dim lngUserDiff(9999, 6) As Long
-        Dim lngDepartementDiff(6) As Long
+        Dim lngDepartmentDiff(6) As Long
         Dim lngTotalDiff(6) As Long
         Dim strOption(6) As String
         Dim intCount As Integer
         Dim intCount3 As Integer
         Dim lngDiffInMinutes As Long
         ' This separator value also marks that no department has been started.
-        Dim pstrSeperator As String = Chr(&HFF)
-        Dim pstrCurrentDepartment As String = pstrSeperator
+        Dim pstrSeparator As String = Chr(&HFF)
+        Dim pstrCurrentDepartment As String = pstrSeparator
         Dim intOption As Integer
         Dim pblnEnd As Boolean = False
         Dim lngTotalMinutes As Integer
@@ -282,13 +282,13 @@ anotherone:
                         Next intCount
 
                         'INITIALIZE
-                        lngDepartementDiff(0) = 0
-                        lngDepartementDiff(1) = 0
-                        lngDepartementDiff(2) = 0
-                        lngDepartementDiff(3) = 0
-                        lngDepartementDiff(4) = 0
-                        lngDepartementDiff(5) = 0
-                        lngDepartementDiff(6) = 0
+                        lngDepartmentDiff(0) = 0
+                        lngDepartmentDiff(1) = 0
+                        lngDepartmentDiff(2) = 0
+                        lngDepartmentDiff(3) = 0
+                        lngDepartmentDiff(4) = 0
+                        lngDepartmentDiff(5) = 0
+                        lngDepartmentDiff(6) = 0
 
                         If pstrCurrentDepartment = "" Then
                             'REPORT PRINT HEADER
@@ -310,13 +310,13 @@ anotherone:
                                 lngUserDiff(intCount, 6)
 
                             'ADD UP DEPARTMENT SUMMARY
-                            lngDepartementDiff(0) = lngDepartementDiff(0) + lngUserDiff(intCount, 0)
-                            lngDepartementDiff(1) = lngDepartementDiff(1) + lngUserDiff(intCount, 1)
-                            lngDepartementDiff(2) = lngDepartementDiff(2) + lngUserDiff(intCount, 2)
-                            lngDepartementDiff(3) = lngDepartementDiff(3) + lngUserDiff(intCount, 3)
-                            lngDepartementDiff(4) = lngDepartementDiff(4) + lngUserDiff(intCount, 4)
-                            lngDepartementDiff(5) = lngDepartementDiff(5) + lngUserDiff(intCount, 5)
-                            lngDepartementDiff(6) = lngDepartementDiff(6) + lngUserDiff(intCount, 6)
+                            lngDepartmentDiff(0) = lngDepartmentDiff(0) + lngUserDiff(intCount, 0)
+                            lngDepartmentDiff(1) = lngDepartmentDiff(1) + lngUserDiff(intCount, 1)
+                            lngDepartmentDiff(2) = lngDepartmentDiff(2) + lngUserDiff(intCount, 2)
+                            lngDepartmentDiff(3) = lngDepartmentDiff(3) + lngUserDiff(intCount, 3)
+                            lngDepartmentDiff(4) = lngDepartmentDiff(4) + lngUserDiff(intCount, 4)
+                            lngDepartmentDiff(5) = lngDepartmentDiff(5) + lngUserDiff(intCount, 5)
+                            lngDepartmentDiff(6) = lngDepartmentDiff(6) + lngUserDiff(intCount, 6)
 
                             'CHECK IF VALID
                             If lngTotalMinutes > 0 Then
@@ -351,13 +351,13 @@ anotherone:
                             Response.Write("</P><P><B>Department : " & Server.HtmlEncode(pstrCurrentDepartment) & " Summary</B></P>")
                         End If
 
-                        lngTotalMinutes = lngDepartementDiff(0) + _
-                            lngDepartementDiff(1) + _
-                            lngDepartementDiff(2) + _
-                            lngDepartementDiff(3) + _
-                            lngDepartementDiff(4) + _
-                            lngDepartementDiff(5) + _
-                            lngDepartementDiff(6)
+                        lngTotalMinutes = lngDepartmentDiff(0) + _
+                            lngDepartmentDiff(1) + _
+                            lngDepartmentDiff(2) + _
+                            lngDepartmentDiff(3) + _
+                            lngDepartmentDiff(4) + _
+                            lngDepartmentDiff(5) + _
+                            lngDepartmentDiff(6)
                         ' Replacing a zero total with 100 avoids dividing by zero. Every category
                         ' is then zero and shows 0.0%.
                         If lngTotalMinutes = 0 Then
@@ -368,9 +368,9 @@ anotherone:
                         Do While intCount3 <= 6
                             'REPORT PRINT USERNAME
                             Response.Write("<B>" & mfPad(strUserName(intCount), 29) & "</B>&nbsp;")
-                            strWhereSQL = Int(lngDepartementDiff(intCount3) / 60) & ":" & Format((lngDepartementDiff(intCount3) Mod 60), "00")
+                            strWhereSQL = Int(lngDepartmentDiff(intCount3) / 60) & ":" & Format((lngDepartmentDiff(intCount3) Mod 60), "00")
                             'REPORT PRINT CATEGORY : TIME : %
-                            Response.Write(mfPad(strOption(intCount3), 15) & "&nbsp;" & mfPad(strWhereSQL, 13) & "&nbsp;" & Format((lngDepartementDiff(intCount3) / lngTotalMinutes) * 100, "##0.0") & "%<BR>")
+                            Response.Write(mfPad(strOption(intCount3), 15) & "&nbsp;" & mfPad(strWhereSQL, 13) & "&nbsp;" & Format((lngDepartmentDiff(intCount3) / lngTotalMinutes) * 100, "##0.0") & "%<BR>")
                             intCount3 = intCount3 + 1
                         Loop
 
