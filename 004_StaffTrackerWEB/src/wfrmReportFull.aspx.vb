@@ -234,7 +234,7 @@ Public Class wfrmReportFull
 anotherone:
                     ' Chr(&HFF) is the "no department yet" marker, so the first row only starts a
                     ' department and prints nothing.
-                    If pstrCurrentDepartment <> Chr(&HFF) Then
+                    If pstrCurrentDepartment <> pstrSeparator Then
 
                         For intCount = 0 To intCount2 - 1
                             blnCountTime = False
