@@ -527,9 +527,6 @@ Public Class wfrmExit
         Dim intSlot As Integer
         Dim intMin As Integer = Val(Format(dteNow, "mm"))
 
-        intHour = Val(Format(dteNow, "HH"))
-        intMin = Val(Format(dteNow, "mm"))
-
         If (intHour < 0) Or (intHour > 23) Then
             'Default to 'Other'
             intGuessDueBack = txtDueBack.Items.Count - 2
