@@ -20,7 +20,6 @@ Public Class wfrmExit
         Dim nowconnection As OleDb.OleDbConnection
         Dim nowcommand As OleDb.OleDbCommand
         Dim rstRecordSet As OleDb.OleDbDataReader
-        Dim strAns As String
         Dim intHour As Integer
         Dim intIndex As Integer
         Dim strAmPm As String
@@ -55,8 +54,7 @@ Public Class wfrmExit
                     nowcommand.Connection = nowconnection
                     rstRecordSet = nowcommand.ExecuteReader()
                     While rstRecordSet.Read
-                        strAns = getDBFieldString(rstRecordSet, 1)
-                        cboBox.Items.Add(strAns.Trim)
+                        cboBox.Items.Add(getDBFieldString(rstRecordSet, 1).Trim)
                     End While
                     rstRecordSet.Close()
                     nowconnection.Close()
@@ -131,12 +129,12 @@ Public Class wfrmExit
                             optButton1.Checked = True
                             txtDueBack.SelectedIndex = intGuessDueBack()
                             txtComments.Text = ""
-                            msUpdateUserStatus(1)
+                            msUpdateUserStatus(conOUT)
                         Case "Gone for Day"
                             optButton4.Checked = True
                             txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
                             txtComments.Text = ""
-                            msUpdateUserStatus(4)
+                            msUpdateUserStatus(conGONE)
                     End Select
                 End If
             End If
@@ -189,21 +187,21 @@ Public Class wfrmExit
     Private Sub optButton0_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optButton0.CheckedChanged
         txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
         txtComments.Text = ""
-        msUpdateUserStatus(0)
+        msUpdateUserStatus(conIN)
     End Sub
 
     Private Sub optButton1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optButton1.CheckedChanged
         ' Out
         txtDueBack.SelectedIndex = intGuessDueBack()
         txtComments.Text = ""
-        msUpdateUserStatus(1)
+        msUpdateUserStatus(conOUT)
     End Sub
 
     Private Sub optButton2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optButton2.CheckedChanged
         ' Meeting
         txtDueBack.SelectedIndex = intGuessDueBack()
         txtComments.Text = ""
-        msUpdateUserStatus(2)
+        msUpdateUserStatus(conMEETING)
 
     End Sub
 
@@ -211,21 +209,21 @@ Public Class wfrmExit
         ' DND
         txtDueBack.SelectedIndex = intGuessDueBack()
         txtComments.Text = ""
-        msUpdateUserStatus(3)
+        msUpdateUserStatus(conDONOTDISTURB)
     End Sub
 
     Private Sub optButton4_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optButton4.CheckedChanged
         'Gone for day
         txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
         txtComments.Text = ""
-        msUpdateUserStatus(4)
+        msUpdateUserStatus(conGONE)
     End Sub
 
     Private Sub optButton5_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optButton5.CheckedChanged
         ' Other
         txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
         txtComments.Text = ""
-        msUpdateUserStatus(5)
+        msUpdateUserStatus(conOTHER)
     End Sub
 
 
@@ -248,20 +246,20 @@ Public Class wfrmExit
         ' If no option has been chosen, no case matches and exit_userstatus keeps whatever an
         ' earlier request stored.
         Select Case varUpdateStatus
-            Case 0
+            Case conIN
                 Session("exit_userstatus") = "In"
                 ' "In" carries no due-back time, so the selection is forced to the empty entry.
                 ' strDueBack and strF1 are then written empty.
                 txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
-            Case 1
+            Case conOUT
                 Session("exit_userstatus") = "Out"
-            Case 2
+            Case conMEETING
                 Session("exit_userstatus") = "Meeting"
-            Case 3
+            Case conDONOTDISTURB
                 Session("exit_userstatus") = "Do Not Disturb"
-            Case 4
+            Case conGONE
                 Session("exit_userstatus") = "Gone for Day"
-            Case 5
+            Case conOTHER
                 ' For the "Other" state, the chosen reason text itself becomes the status.
                 Session("exit_userstatus") = cboBox.Items(cboBox.SelectedIndex).Text
         End Select
@@ -329,7 +327,7 @@ Public Class wfrmExit
                     If Not strF1Value Is Nothing Then
                         nowcommand.Parameters.Add("@strF1", strF1Value)
                     End If
-                    nowcommand.Parameters.Add("@strLastChangeBy", Format(Now, "yyyy/MM/dd HH:mm:ss") & " by " & Session("username") & " (" & Request.UserHostAddress & ")")
+                    nowcommand.Parameters.Add("@strLastChangeBy", Format(Now, conDATEFORMAT) & " by " & Session("username") & " (" & Request.UserHostAddress & ")")
                     nowcommand.Parameters.Add("@strComments", txtComments.Text & "")
                     nowcommand.Parameters.Add("@strF2", strUserID & "")
                     If nowcommand.ExecuteNonQuery() = 0 And bolFlag = False Then
@@ -338,7 +336,7 @@ Public Class wfrmExit
                         nowinsert.Parameters.Add("@strLocation", Session("exit_userstatus") & "")
                         nowinsert.Parameters.Add("@strName", cboUser.SelectedItem.Text & "")
                         ' The UPDATE on the next pass overwrites this "by System" stamp.
-                        nowinsert.Parameters.Add("@strLastChangeBy", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), "yyyy/MM/dd HH:mm:ss") & " by System")
+                        nowinsert.Parameters.Add("@strLastChangeBy", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), conDATEFORMAT) & " by System")
                         nowinsert.Parameters.Add("@strF2", strUserID & "")
                         ' If the insert did not add exactly one row, the UPDATE is not retried.
                         If nowinsert.ExecuteNonQuery() <> 1 Then
@@ -371,7 +369,7 @@ Public Class wfrmExit
             ' userdueback holds the index as picked, not the template index.
             Session("userdueback") = txtDueBack.SelectedIndex
             Session("usercomments") = txtComments.Text
-            Session("userlastprompt") = Format(Now, "yyyy/MM/dd HH:mm:ss")
+            Session("userlastprompt") = Format(Now, conDATEFORMAT)
 
             Try
                 'Update the exit_username                                                     
@@ -395,7 +393,7 @@ Public Class wfrmExit
                 If Not strF1Value Is Nothing Then
                     nowcommand.Parameters.Add("@strF1", strF1Value)
                 End If
-                nowcommand.Parameters.Add("@strLastChangeBy", Format(Now, "yyyy/MM/dd HH:mm:ss") & " by " & Session("username") & " (" & Request.UserHostAddress & ")")
+                nowcommand.Parameters.Add("@strLastChangeBy", Format(Now, conDATEFORMAT) & " by " & Session("username") & " (" & Request.UserHostAddress & ")")
                 nowcommand.Parameters.Add("@strComments", txtComments.Text & "")
                 ' exit_username was copied from username in Page_Init.
                 nowcommand.Parameters.Add("@strF2", Session("exit_username") & "")
@@ -419,10 +417,8 @@ Public Class wfrmExit
             If Session("exitupdatestatus") <> "yes" Then
                 'If we are locking screen then exit out of Staff Tracker.WEB
                 Dim strFieldValueAns As String
-                Dim strFieldNameAns As String = "ExitURL"
-                Dim strSection As String = "System"
 
-                gIniRead(strSection, strFieldNameAns, strFieldValueAns)
+                gIniRead("System", "ExitURL", strFieldValueAns)
 
                 ' With no ExitURL configured, or when switching user, the session is kept and the
                 ' login page is shown. Otherwise the session is ended and the browser opens
@@ -446,7 +442,7 @@ Public Class wfrmExit
         txtDueBack.Items(txtDueBack.SelectedIndex).Text <> "Other" Then
             ' TimeValue compares time of day only. A slot earlier than the current server time is
             ' replaced by the guessed due-back slot.
-            If TimeValue(Format(Now, "yyyy/MM/dd HH:mm:ss")) > TimeValue(txtDueBack.Items(txtDueBack.SelectedIndex).Text) Then
+            If TimeValue(Format(Now, conDATEFORMAT)) > TimeValue(txtDueBack.Items(txtDueBack.SelectedIndex).Text) Then
                 Beep()
                 txtDueBack.SelectedIndex = intGuessDueBack()
             End If
@@ -454,17 +450,17 @@ Public Class wfrmExit
 
         'Force change event to save time/comments so that a flag set in change events is reset
         If optButton0.Checked Then
-            msUpdateUserStatus(0)
+            msUpdateUserStatus(conIN)
         ElseIf optButton1.Checked Then
-            msUpdateUserStatus(1)
+            msUpdateUserStatus(conOUT)
         ElseIf optButton2.Checked Then
-            msUpdateUserStatus(2)
+            msUpdateUserStatus(conMEETING)
         ElseIf optButton3.Checked Then
-            msUpdateUserStatus(3)
+            msUpdateUserStatus(conDONOTDISTURB)
         ElseIf optButton4.Checked Then
-            msUpdateUserStatus(4)
+            msUpdateUserStatus(conGONE)
         ElseIf optButton5.Checked Then
-            msUpdateUserStatus(5)
+            msUpdateUserStatus(conOTHER)
         End If
     End Sub
 
@@ -474,17 +470,17 @@ Public Class wfrmExit
     ''' </summary>
     Private Sub txtComments_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtComments.TextChanged
         If optButton0.Checked Then
-            msUpdateUserStatus(0)
+            msUpdateUserStatus(conIN)
         ElseIf optButton1.Checked Then
-            msUpdateUserStatus(1)
+            msUpdateUserStatus(conOUT)
         ElseIf optButton2.Checked Then
-            msUpdateUserStatus(2)
+            msUpdateUserStatus(conMEETING)
         ElseIf optButton3.Checked Then
-            msUpdateUserStatus(3)
+            msUpdateUserStatus(conDONOTDISTURB)
         ElseIf optButton4.Checked Then
-            msUpdateUserStatus(4)
+            msUpdateUserStatus(conGONE)
         ElseIf optButton5.Checked Then
-            msUpdateUserStatus(5)
+            msUpdateUserStatus(conOTHER)
         End If
     End Sub
 
@@ -499,19 +495,19 @@ Public Class wfrmExit
         Session("exit_userstateno") = intStatus
         'Grey out parms
 
-        If intStatus = 5 Then
+        If intStatus = conOTHER Then
             ' The reason list is only usable for the Other state.
             cboBox.Enabled = True
         Else
             cboBox.Enabled = False
         End If
 
-        If intStatus = 0 Or intStatus = 5 Or intStatus = 4 Then
+        If intStatus = conIN Or intStatus = conOTHER Or intStatus = conGONE Then
             'Note footer does not need to be set here
             lblWarn.Visible = False
             btnUpdate.Enabled = True
 
-        ElseIf txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1 And intStatus <> 0 And intStatus <> 5 And intStatus <> 4 Then
+        ElseIf txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1 And intStatus <> conIN And intStatus <> conOTHER And intStatus <> conGONE Then
             lblWarn.Visible = True
             btnUpdate.Enabled = False
         Else
@@ -528,28 +524,25 @@ Public Class wfrmExit
     Private Function intGuessDueBack()
         Dim dteNow As Date = Now.AddMinutes(Session("TIMEZONE_DIF"))
         Dim intHour As Integer = Val(Format(dteNow, "HH"))
-        Dim intTotalMin As Integer
+        Dim intSlot As Integer
         Dim intMin As Integer = Val(Format(dteNow, "mm"))
-
-        intHour = Val(Format(dteNow, "HH"))
-        intMin = Val(Format(dteNow, "mm"))
 
         If (intHour < 0) Or (intHour > 23) Then
             'Default to 'Other'
             intGuessDueBack = txtDueBack.Items.Count - 2
         Else
-            intTotalMin = intHour * 4
+            intSlot = intHour * 4
             If intMin > 45 Then
-                intTotalMin += 4
+                intSlot += 4
             ElseIf intMin > 30 Then
-                intTotalMin += 3
+                intSlot += 3
             ElseIf intMin > 15 Then
-                intTotalMin += 2
+                intSlot += 2
             ElseIf intMin > 0 Then
-                intTotalMin += 1
+                intSlot += 1
             End If
             ' After 23:30 the result reaches 96 ("Other") or 97 (the empty entry).
-            intGuessDueBack = intTotalMin + 1
+            intGuessDueBack = intSlot + 1
         End If
     End Function
 
@@ -595,7 +588,7 @@ Public Class wfrmExit
             cmd = New OleDb.OleDbCommand("INSERT INTO tblAudit ([strName], [strLocation], [strLastChangeBy]) VALUES (?, ?, ?)", OleConn)
             cmd.Parameters.Add("@strName", strUsersName & "")
             cmd.Parameters.Add("@strLocation", strOpt & "")
-            cmd.Parameters.Add("@strLastChangeBy", Format(Now(), "yyyy/MM/dd HH:mm:ss") & " by " & Trim(strBy) & " (" & Request.UserHostAddress & ")")
+            cmd.Parameters.Add("@strLastChangeBy", Format(Now(), conDATEFORMAT) & " by " & Trim(strBy) & " (" & Request.UserHostAddress & ")")
             cmd.ExecuteNonQuery()
         End If
         Exit Sub

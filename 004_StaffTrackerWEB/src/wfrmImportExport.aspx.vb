@@ -182,7 +182,6 @@ Public Class wfrmImportExport
             Dim rsRecords As OleDb.OleDbDataReader, cmdDBCommand As OleDb.OleDbCommand
             Dim cnDatabase As OleDb.OleDbConnection
             Dim cnDatabaseContFN As OleDb.OleDbConnection
-            Dim cnDatabaseAttFN As OleDb.OleDbConnection
             Dim strRecord As String
             Dim OpId As String
             Dim strSurname As String
@@ -194,7 +193,6 @@ Public Class wfrmImportExport
             Dim intClosePos As Integer
             Dim cmdDBCreateCommand As OleDb.OleDbCommand
             cnDatabaseContFN = New OleDb.OleDbConnection()
-            cnDatabaseAttFN = New OleDb.OleDbConnection()
             cnDatabase = New OleDb.OleDbConnection()
             Try
                 cnDatabase.ConnectionString = gfGetDBConnectionString(gstrDatabaseName)
@@ -250,7 +248,7 @@ Public Class wfrmImportExport
                                 cmdDBCreateCommand.ExecuteNonQuery()
 
                                 'Staff Tracker.MDB  
-                                cmdDBCreateCommand = New OleDb.OleDbCommand("UPDATE tblLocation SET [strLocation]='Unknown', [strName]=?, [strPhone]=?, [strPhoneExt]=?, [strLastChangeBy] = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & " by System' WHERE [strF2]=?", cnDatabaseContFN)
+                                cmdDBCreateCommand = New OleDb.OleDbCommand("UPDATE tblLocation SET [strLocation]='Unknown', [strName]=?, [strPhone]=?, [strPhoneExt]=?, [strLastChangeBy] = '" & Format(Now, conDATEFORMAT) & " by System' WHERE [strF2]=?", cnDatabaseContFN)
                                 cmdDBCreateCommand.Parameters.Add("@Name", OleDb.OleDbType.VarWChar).Value = Trim(strFirstname) & " " & Trim(strSurname)
                                 cmdDBCreateCommand.Parameters.Add("@Phone", OleDb.OleDbType.VarWChar).Value = Trim(strPhone)
                                 cmdDBCreateCommand.Parameters.Add("@PhoneExt", OleDb.OleDbType.VarWChar).Value = Trim(strPhoneExt)
@@ -273,7 +271,7 @@ Public Class wfrmImportExport
                             cmdDBInsertCommand.ExecuteNonQuery()
 
                             'Staff Tracker.MDB
-                            cmdDBInsertCommand = New OleDb.OleDbCommand("INSERT INTO tblLocation ([strLocation], [strName], [strPhone], [strPhoneExt], [strLastChangeBy], [strComments], [strF2]) VALUES ('Unknown', ?, ?, ?, '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & " by System', 'New record', ?)", cnDatabaseContFN)
+                            cmdDBInsertCommand = New OleDb.OleDbCommand("INSERT INTO tblLocation ([strLocation], [strName], [strPhone], [strPhoneExt], [strLastChangeBy], [strComments], [strF2]) VALUES ('Unknown', ?, ?, ?, '" & Format(Now, conDATEFORMAT) & " by System', 'New record', ?)", cnDatabaseContFN)
                             cmdDBInsertCommand.Parameters.Add("@Name", OleDb.OleDbType.VarWChar).Value = Trim(strFirstname) & " " & Trim(strSurname)
                             cmdDBInsertCommand.Parameters.Add("@Phone", OleDb.OleDbType.VarWChar).Value = Trim(strPhone)
                             cmdDBInsertCommand.Parameters.Add("@PhoneExt", OleDb.OleDbType.VarWChar).Value = Trim(strPhoneExt)

@@ -136,7 +136,7 @@ Public Class wfrmMainMenu
 		Dim strAutoConnect As String
 		Dim strExternalSiteTitle As String = ""
 
-		' With buffering on, the Flush at 353 sends the title and refresh timer before any later
+		' With buffering on, the Flush sends the title and refresh timer before any later
 		' script output. NoCache makes each refresh run the page again.
 		Response.BufferOutput = True
 		Response.Cache.SetCacheability(HttpCacheability.NoCache)
@@ -152,14 +152,14 @@ Public Class wfrmMainMenu
 			ViewState("userstatus") = "In"
 
 			'default state to In
-			Session("userstateno") = CShort(0)
-			ViewState("userstateno") = CShort(0)
+			Session("userstateno") = conIN
+			ViewState("userstateno") = conIN
 			Session("userdueback") = 0
 			Session("usercomments") = ""
 			optButton0.Checked = True
 
-			' Stored as yyyy/MM/dd HH:mm:ss so that DateDiff at 358 can parse it back.
-			Session("userlastprompt") = Format(Now, "yyyy/MM/dd HH:mm:ss")
+			' Stored as yyyy/MM/dd HH:mm:ss so that DateDiff can parse it back.
+			Session("userlastprompt") = Format(Now, conDATEFORMAT)
 			Session("loggingin") = "false"
 
 			For i = 0 To 5
@@ -232,7 +232,7 @@ Public Class wfrmMainMenu
 			txtDueBack.Items.Add("")
 			txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
 
-			Session("userlastprompt") = Format(Now, "yyyy/MM/dd HH:mm:ss")
+			Session("userlastprompt") = Format(Now, conDATEFORMAT)
 
 			ViewState("userother") = ""
 
@@ -260,15 +260,15 @@ Public Class wfrmMainMenu
 				If Session("userstateno") Then
 					ViewState("userstateno") = Session("userstateno")
 					Select Case ViewState("userstateno")
-						Case 0 : optButton0.Checked = True
-						Case 1 : optButton1.Checked = True
-						Case 2 : optButton2.Checked = True
-						Case 3 : optButton3.Checked = True
-						Case 4 : optButton4.Checked = True
-						Case 5 : optButton5.Checked = True
+						Case conIN : optButton0.Checked = True
+						Case conOUT : optButton1.Checked = True
+						Case conMEETING : optButton2.Checked = True
+						Case conDONOTDISTURB : optButton3.Checked = True
+						Case conGONE : optButton4.Checked = True
+						Case conOTHER : optButton5.Checked = True
 					End Select
 				Else
-					ViewState("userstateno") = CShort(0)
+					ViewState("userstateno") = conIN
 					optButton0.Checked = True
 				End If
 
@@ -280,7 +280,7 @@ Public Class wfrmMainMenu
 				End If
 
 				If Session("userlastprompt") = "" Then
-					Session("userlastprompt") = Format(Now, "yyyy/MM/dd HH:mm:ss")
+					Session("userlastprompt") = Format(Now, conDATEFORMAT)
 				End If
 			End If
 
@@ -374,7 +374,7 @@ Public Class wfrmMainMenu
 		If gintPromptDelay <> 0 Then
 			'msPromptExit =============================='
 			If ViewState("userstatus") = "In" Then
-				If DateDiff("n", Session("userlastprompt"), Format(Now, "yyyy/MM/dd HH:mm:ss")) >= (gintPromptDelay * 60) Then
+				If DateDiff("n", Session("userlastprompt"), Format(Now, conDATEFORMAT)) >= (gintPromptDelay * 60) Then
 					bolNotify = True
 				End If
 			Else
@@ -403,24 +403,24 @@ Public Class wfrmMainMenu
 
 	Private Sub btnUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpdate.Click
 		If optButton0.Checked = True Then
-			msUpdateUserStatus(0)
+			msUpdateUserStatus(conIN)
 		ElseIf optButton1.Checked = True Then
-			msUpdateUserStatus(1)
+			msUpdateUserStatus(conOUT)
 		ElseIf optButton2.Checked = True Then
-			msUpdateUserStatus(2)
+			msUpdateUserStatus(conMEETING)
 		ElseIf optButton3.Checked = True Then
-			msUpdateUserStatus(3)
+			msUpdateUserStatus(conDONOTDISTURB)
 		ElseIf optButton4.Checked = True Then
-			msUpdateUserStatus(4)
+			msUpdateUserStatus(conGONE)
 		ElseIf optButton5.Checked = True Then
-			msUpdateUserStatus(5)
+			msUpdateUserStatus(conOTHER)
 		End If
 	End Sub
 
 	Private Sub txtDueBack_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtDueBack.SelectedIndexChanged
 		If txtDueBack.Items(txtDueBack.SelectedIndex).Text <> "" And txtDueBack.Items(txtDueBack.SelectedIndex).Text <> "Other" Then
 			' This compares the chosen slot with the user's clock, the server's plus TIMEZONE_DIF.
-			If (TimeValue(Format(Now.AddMinutes(Session("TIMEZONE_DIF")), "yyyy/MM/dd HH:mm:ss")) > TimeValue(txtDueBack.Items(txtDueBack.SelectedIndex).Text)) Then
+			If (TimeValue(Format(Now.AddMinutes(Session("TIMEZONE_DIF")), conDATEFORMAT)) > TimeValue(txtDueBack.Items(txtDueBack.SelectedIndex).Text)) Then
 				Beep()
 				' The selection must be set to the blank entry first, because intGuessDueBack only
 				' guesses when the selected value is empty. Otherwise it would return the past
@@ -549,13 +549,13 @@ Public Class wfrmMainMenu
 			comNotify.Parameters.Add(New OleDbParameter("@staffid", Session("username") & ""))
 			rsNotify = comNotify.ExecuteReader
 			While rsNotify.Read
-				' A "notify_" flag is set per staff ID elsewhere. Clearing it at 541 once that
+				' A "notify_" flag is set per staff ID elsewhere. Clearing it once that
 				' person shows as In means each arrival is announced only once.
 				If Session("notify_" & getDBFieldString(rsNotify, 0)) Then
 					If strW <> "" Then
 						strW = strW & ", "
 					End If
-					' Builds one ? per flagged colleague. Parameters are added at 533 in the same
+					' Builds one ? per flagged colleague. Parameters are added in the same
 					' order as colNotify.
 					strW = strW & "?"
 					colNotify.Add(getDBFieldString(rsNotify, 0).Trim)
@@ -615,10 +615,10 @@ Public Class wfrmMainMenu
 				' The reader must be closed before another command runs on the same connection.
 				' ADO.NET allows only one open reader per connection.
 				rsTemp.Close()
-				Dim OCMdasasas As OleDbCommand = New OleDbCommand("DELETE * FROM tblMessage WHERE strNameTo = ? AND strMessage = ?", OleDbConnection1)
-				OCMdasasas.Parameters.Add(New OleDbParameter("@nameto", ViewState("username") & ""))
-				OCMdasasas.Parameters.Add(New OleDbParameter("@message", CStr(Chr(&HFF))))
-				OCMdasasas.ExecuteNonQuery()
+				Dim comDelete As OleDbCommand = New OleDbCommand("DELETE * FROM tblMessage WHERE strNameTo = ? AND strMessage = ?", OleDbConnection1)
+				comDelete.Parameters.Add(New OleDbParameter("@nameto", ViewState("username") & ""))
+				comDelete.Parameters.Add(New OleDbParameter("@message", CStr(Chr(&HFF))))
+				comDelete.ExecuteNonQuery()
 
 				msExitNow()
 
@@ -757,7 +757,7 @@ Public Class wfrmMainMenu
 		' States 1 to 3 (Out, Meeting, Do Not Disturb) must have a due-back. If the blank last
 		' entry is selected, the warning is shown and nothing is saved or audited. In, Other, Gone
 		' for Day and Logged Out may be saved without one.
-		If txtDueBack.SelectedIndex = (txtDueBack.Items.Count - 1) And intStatus <> 0 And intStatus <> 5 And intStatus <> 4 And intStatus <> 6 Then
+		If txtDueBack.SelectedIndex = (txtDueBack.Items.Count - 1) And intStatus <> conIN And intStatus <> conOTHER And intStatus <> conGONE And intStatus <> conLOGGEDOUT Then
 			'<show warning>
 			lblWarn.Visible = True
 			Exit Sub
@@ -774,20 +774,20 @@ Public Class wfrmMainMenu
 		' Logout
 
 		Select Case intStatus
-			Case 0
+			Case conIN
 				ViewState("userstatus") = "In"
-			Case 1
+			Case conOUT
 				ViewState("userstatus") = "Out"
-			Case 2
+			Case conMEETING
 				ViewState("userstatus") = "Meeting"
-			Case 3
+			Case conDONOTDISTURB
 				ViewState("userstatus") = "Do Not Disturb"
-			Case 4
+			Case conGONE
 				ViewState("userstatus") = "Gone for Day"
-			Case 5
+			Case conOTHER
 				cboBox.Enabled = True
 				ViewState("userstatus") = cboBox.Items(cboBox.SelectedIndex).Text
-			Case 6
+			Case conLOGGEDOUT
 				ViewState("userstatus") = "Logged Out"
 		End Select
 
@@ -851,7 +851,7 @@ Public Class wfrmMainMenu
 			OleOrder.Parameters.Add(New OleDbParameter("@f1", strF1Value))
 			' The change stamp uses the user's local time (server time plus TIMEZONE_DIF),
 			' followed by the user name and client address.
-			OleOrder.Parameters.Add(New OleDbParameter("@changeby", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), "yyyy/MM/dd HH:mm:ss") & " by " & Session("username") & " (" & Request.UserHostAddress & ")"))
+			OleOrder.Parameters.Add(New OleDbParameter("@changeby", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), conDATEFORMAT) & " by " & Session("username") & " (" & Request.UserHostAddress & ")"))
 			OleOrder.Parameters.Add(New OleDbParameter("@comments", txtComments.Text))
 			OleOrder.Parameters.Add(New OleDbParameter("@f2", Session("username") & ""))
 			OleOrder.Parameters.Add(New OleDbParameter("@wheref2", Session("username") & ""))
@@ -938,14 +938,14 @@ Public Class wfrmMainMenu
 				rsFind.Close()
 
 				' tblStaff [Phone Number] goes into strPhone and [Position] into strPhoneExt. The
-				' department filter at 437 and the "Location" sort both use strPhone.
+				' department filter and the "Location" sort both use strPhone.
 				Dim OleLocation As OleDbCommand = New OleDbCommand("INSERT INTO tblLocation " & _
 					"([strLocation], [strName], [strPhone], [strLastChangeBy], strF2, [strPhoneExt]) VALUES " & _
 					"(?, ?, ?, ?, ?, ?)", OleDbConnection1)
 				OleLocation.Parameters.Add(New OleDbParameter("@location", ViewState("userstatus") & ""))
 				OleLocation.Parameters.Add(New OleDbParameter("@name", Session("userfullname") & ""))
 				OleLocation.Parameters.Add(New OleDbParameter("@phone", ViewState("userphone") & ""))
-				OleLocation.Parameters.Add(New OleDbParameter("@changeby", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), "yyyy/MM/dd HH:mm:ss") & " by System"))
+				OleLocation.Parameters.Add(New OleDbParameter("@changeby", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), conDATEFORMAT) & " by System"))
 				OleLocation.Parameters.Add(New OleDbParameter("@f2", Session("username") & ""))
 				OleLocation.Parameters.Add(New OleDbParameter("@phoneext", ViewState("userdepartment") & ""))
 				OleLocation.ExecuteNonQuery()
@@ -1028,7 +1028,7 @@ Public Class wfrmMainMenu
 			Dim OleOrder As OleDbCommand = New OleDbCommand("INSERT INTO tblAudit ([strName], [strLocation], [strLastChangeBy]) VALUES (?, ?, ?)", OleConn)
 			OleOrder.Parameters.Add(New OleDbParameter("@name", strUsersName & ""))
 			OleOrder.Parameters.Add(New OleDbParameter("@location", strOpt & ""))
-			OleOrder.Parameters.Add(New OleDbParameter("@changeby", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), "yyyy/MM/dd HH:mm:ss") & " by " & Trim(strBy) & " (" & Request.UserHostAddress & ")"))
+			OleOrder.Parameters.Add(New OleDbParameter("@changeby", Format(Now.AddMinutes(Session("TIMEZONE_DIF")), conDATEFORMAT) & " by " & Trim(strBy) & " (" & Request.UserHostAddress & ")"))
 			OleOrder.ExecuteNonQuery()
 		End If
 		Exit Sub
@@ -1054,7 +1054,7 @@ GenericError:
 		ViewState("currentsort") = strName
 
 		' Header "Phone" sorts on strPhoneExt and "Location" on strPhone, the same mapping as the
-		' default sort at 309. A name not listed leaves strSortColumn empty. The resulting " ASC"
+		' default sort. A name not listed leaves strSortColumn empty. The resulting " ASC"
 		' or " DESC" is then rejected by mfOrderClause and replaced by a name sort.
 		Select Case (strName)
 			Case "Status"
@@ -1160,7 +1160,7 @@ GenericError:
 
 	Private Sub msReadSettings(ByVal strCurrentOpId As String)
 		Dim i As Integer
-		Dim ReaderState As String
+		Dim strRefresh As String
 
 		Call gfImpersonate(False, "", "", "")
 
@@ -1200,16 +1200,16 @@ GenericError:
 		' Maps the refresh setting to milliseconds for the client timer: 0 is 10 s, 1 is 30 s, 2
 		' is 60 s, 3 is 5 minutes, 4 is 10 minutes, and any other value is 10 s.
 		Select Case ViewState("gbolStaffTracker_RefreshRate")
-			Case 0 : ReaderState = Str(10000.0)
-			Case 1 : ReaderState = Str(30000.0)
-			Case 2 : ReaderState = Str(60000.0)
-			Case 3 : ReaderState = Str(300000.0)
-			Case 4 : ReaderState = Str(600000.0)
-			Case Else : ReaderState = Str(10000.0)
+			Case 0 : strRefresh = Str(10000.0)
+			Case 1 : strRefresh = Str(30000.0)
+			Case 2 : strRefresh = Str(60000.0)
+			Case 3 : strRefresh = Str(300000.0)
+			Case 4 : strRefresh = Str(600000.0)
+			Case Else : strRefresh = Str(10000.0)
 		End Select
 		' Str puts a leading space before a positive number, which would break the setInterval
 		' argument, so it is trimmed.
-		ViewState("gbolStaffTracker_RefreshRateFull") = Trim$(ReaderState)
+		ViewState("gbolStaffTracker_RefreshRateFull") = Trim$(strRefresh)
 
 		If gIniRead("User Settings - " & strCurrentOpId, "MinStartup", ViewState("gbolStaffTracker_MinStartup")) = 0 Then
 			ViewState("gbolStaffTracker_MinStartup") = "False"
@@ -1266,12 +1266,12 @@ GenericError:
 		' The blank entry is selected before saving, so In is stored with no due-back.
 		txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
 		txtComments.Text = ""
-		msUpdateUserStatus(0)
+		msUpdateUserStatus(conIN)
 	End Sub
 
 	Private Sub optButton1_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles optButton1.CheckedChanged
 		txtComments.Text = ""
-		msUpdateUserStatus(1)
+		msUpdateUserStatus(conOUT)
 		' The status is saved before the guess. With the blank due-back still selected, states 1
 		' to 3 stop at the warning in msUpdateUserStatus. The guessed slot is then only filled in
 		' for the user to confirm with Update.
@@ -1280,13 +1280,13 @@ GenericError:
 
 	Private Sub optButton2_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles optButton2.CheckedChanged
 		txtComments.Text = ""
-		msUpdateUserStatus(2)
+		msUpdateUserStatus(conMEETING)
 		txtDueBack.SelectedIndex = intGuessDueBack()
 	End Sub
 
 	Private Sub optButton3_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles optButton3.CheckedChanged
 		txtComments.Text = ""
-		msUpdateUserStatus(3)
+		msUpdateUserStatus(conDONOTDISTURB)
 		txtDueBack.SelectedIndex = intGuessDueBack()
 	End Sub
 
@@ -1295,7 +1295,7 @@ GenericError:
 		' again every second until the user logs out.
 		Dim ExitURL As String
 		txtComments.Text = ""
-		msUpdateUserStatus(4)
+		msUpdateUserStatus(conGONE)
 		gIniRead("System", "ExitURL", ExitURL)
 		If ExitURL = "" Then
 			ExitURL = "wfrmLoadLogin.aspx"
@@ -1317,7 +1317,7 @@ GenericError:
 
 	Private Sub optButton5_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles optButton5.CheckedChanged
 		txtComments.Text = ""
-		msUpdateUserStatus(5)
+		msUpdateUserStatus(conOTHER)
 	End Sub
 
 	Public Function mfGetLocation(ByVal strLoc As String) As String
@@ -1352,7 +1352,7 @@ GenericError:
 			' offset to it would go below the smallest Date and fail. Adding 7 days first leaves
 			' room for that, and only the time part is formatted.
 			tmpTime = tmpTime.AddDays(7)
-			' Due-back is stored in server time at 723, so the user's offset is added back here
+			' Due-back is stored in server time, so the user's offset is added back here
 			' for display.
 			tmpTime = tmpTime.AddMinutes(Session("TIMEZONE_DIF"))
 
@@ -1384,7 +1384,7 @@ GenericError:
 					' State 6 is exempt from the due-back warning. With the blank entry selected,
 					' Logged Out is saved with no due-back before the exit script is written.
 					txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
-					msUpdateUserStatus(6)
+					msUpdateUserStatus(conLOGGEDOUT)
 					msExitNow()
 				End If
 			Case "fileConnectOtherSite"
@@ -1438,7 +1438,7 @@ GenericError:
 						"height=' + xheight + ' width=' + xwidth + ' top=' + xtop + ' left=' + xleft, false);window.opener = self;window.close();</script>")
 				Else
 					txtDueBack.SelectedIndex = txtDueBack.Items.Count - 1
-					msUpdateUserStatus(6)
+					msUpdateUserStatus(conLOGGEDOUT)
 					msExitNow()
 				End If
 			Case "usersNotifyWhenIn"
