@@ -327,7 +327,7 @@ Public Class mwfrmSplash
                 strDueBack_Str & " strLastChangeBy=?, strComments = ? WHERE strF2=?", connUpdateLoc)
             commUpdateLoc.Parameters.AddWithValue("@Location", ViewState("NewStatus"))
             If strDueBack IsNot Nothing Then commUpdateLoc.Parameters.AddWithValue("@DueBack", strDueBack)
-            commUpdateLoc.Parameters.AddWithValue("@LastChangeBy", Format(Now, "yyyy/MM/dd HH:mm:ss") & " by " & ViewState("CurrentUserId") & " (Via GPRS)")
+            commUpdateLoc.Parameters.AddWithValue("@LastChangeBy", Format(Now, conDATEFORMAT) & " by " & ViewState("CurrentUserId") & " (Via GPRS)")
             commUpdateLoc.Parameters.AddWithValue("@Comments", txtComments.Text.Trim)
             commUpdateLoc.Parameters.AddWithValue("@StaffID", ViewState("CurrentUserId"))
             commUpdateLoc.ExecuteNonQuery()

@@ -214,7 +214,7 @@ Skip1:              rstData.MoveNext()
                         ' DateDiff "h" counts hour boundaries, so with gintPromptDelay 2 the
                         ' status expires once more than 3 have passed. Break, Leave, Other and
                         ' Unknown never expire by this rule.
-                        If DateDiff("h", gfGetDateFromStr(rstData.Fields("strLastChangeBy").Value) & " " & Mid(rstData.Fields("strLastChangeBy").Value, 12, 8), Format(Now, "yyyy/MM/dd HH:mm:ss")) _
+                        If DateDiff("h", gfGetDateFromStr(rstData.Fields("strLastChangeBy").Value) & " " & Mid(rstData.Fields("strLastChangeBy").Value, 12, 8), Format(Now, conDATEFORMAT)) _
                                 > gintPromptDelay + 1 And _
                             (rstData.Fields("strLocation").Value = "In" Or _
                             rstData.Fields("strLocation").Value = "Out" Or _
@@ -226,7 +226,7 @@ Skip1:              rstData.MoveNext()
                           Not rstData.Fields("strLocation").Value = "Other" And _
                           Not rstData.Fields("strLocation").Value = "Unknown") Then
                             fStatusExpired = True
-                        ElseIf rstData.Fields("strLocation").Value = "Gone for Day" And DateDiff("y", gfGetDateFromStr(rstData.Fields("strLastChangeBy").Value), Format(Now, "yyyy/MM/dd HH:mm:ss")) > 0 Then
+                        ElseIf rstData.Fields("strLocation").Value = "Gone for Day" And DateDiff("y", gfGetDateFromStr(rstData.Fields("strLastChangeBy").Value), Format(Now, conDATEFORMAT)) > 0 Then
                             ' Gone for Day expires as soon as the calendar day has changed since
                             ' the last stamp.
                             fStatusExpired = True
@@ -248,7 +248,7 @@ Skip1:              rstData.MoveNext()
                             rstData.Fields("strDueBack").Value = ""
                             ' Same stamp format that gfGetDateFromStr and the hour check parse on
                             ' later passes.
-                            rstData.Fields("strLastChangeBy").Value = Format(Now, "yyyy/MM/dd HH:mm:ss") & " by System"
+                            rstData.Fields("strLastChangeBy").Value = Format(Now, conDATEFORMAT) & " by System"
                             rstData.Update()
                             Call msUpdateAudit("Unknown", "System", rstData.Fields("strName").Value, False)
                         End If
@@ -276,7 +276,7 @@ On2:                rstData.MoveNext()
                     Do Until rstData.EOF
                         ' Setting 3 keeps 28 days, so a record is deleted once its date is more
                         ' than 28 calendar days back.
-                        If DateDiff("d", gfGetDateFromStr(rstData.Fields("strLastChangeBy").Value), Format(Now, "yyyy/MM/dd HH:mm:ss")) > i Then
+                        If DateDiff("d", gfGetDateFromStr(rstData.Fields("strLastChangeBy").Value), Format(Now, conDATEFORMAT)) > i Then
                             rstData.Delete()
                         End If
                         rstData.MoveNext()
@@ -374,7 +374,7 @@ GetDateFromStr_Err:
 40:         rstData.AddNew()
 50:         rstData.Fields("strName").Value = strUsersName
 60:         rstData.Fields("strLocation").Value = strOpt
-70:         rstData.Fields("strLastChangeBy").Value = Format(Now, "yyyy/MM/dd HH:mm:ss") & " by " & Trim(strBy)
+70:         rstData.Fields("strLastChangeBy").Value = Format(Now, conDATEFORMAT) & " by " & Trim(strBy)
 80:         rstData.Update()
 90:         rstData.Close()
 100:        rstData = Nothing
