@@ -7,12 +7,12 @@ mkdir -p stubs/Win32/lib
 for c in stubs/Win32/*.c; do
   [ -f "$c" ] && gcc -shared -fPIC -O2 -o "stubs/Win32/lib/lib$(basename "$c" .c).so" "$c"
 done
-for p in 001_*/src/*.csproj 002_*/src/*.csproj stubs/*/*.vbproj 004_*/src/*.vbproj 003_*/src/*.vbproj 005_*/src/*.vbproj tests/*/*.csproj tests/*/*.vbproj; do
+for p in GarsaVia.Web.UI.SmartLinks/src/*.csproj 002_*/src/*.csproj stubs/*/*.vbproj 004_*/src/*.vbproj 003_*/src/*.vbproj 005_*/src/*.vbproj tests/*/*.csproj tests/*/*.vbproj; do
   [ -f "$p" ] || continue
   echo "== build $p"
   dotnet build "$p" -nologo -clp:ErrorsOnly -v q
 done
-for site in 001_GarsaViaWebUISmartLinks/example tests/SmartLinks.Tests/pages; do
+for site in GarsaVia.Web.UI.SmartLinks/example tests/SmartLinks.Tests/pages; do
   mkdir -p $site/bin
-  cp 001_GarsaViaWebUISmartLinks/src/bin/Debug/*.dll $site/bin/
+  cp GarsaVia.Web.UI.SmartLinks/src/bin/Debug/*.dll $site/bin/
 done

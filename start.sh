@@ -45,8 +45,8 @@ case "${1:-}" in
     while [ ! -s .run/server.pid ]; do sleep 0.2; done
     echo "Staff Tracker Server is running on DISPLAY $DISPLAY (process $(cat .run/server.pid)); it stops from its Quit button, or: kill $(cat .run/server.pid)";;
   example)
-    built 001_GarsaViaWebUISmartLinks/example/bin/GarsaVia.Web.UI.SmartLinks.dll
-    bash serve.sh start 001_GarsaViaWebUISmartLinks/example 8081
+    built GarsaVia.Web.UI.SmartLinks/example/bin/GarsaVia.Web.UI.SmartLinks.dll
+    bash serve.sh start GarsaVia.Web.UI.SmartLinks/example 8081
     echo "SmartLinks example: http://127.0.0.1:8081/Default.aspx";;
   stop-example)
     bash serve.sh stop 8081;;

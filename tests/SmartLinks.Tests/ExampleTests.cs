@@ -16,7 +16,7 @@ namespace SmartLinks.Tests
 
 		/// <summary>The example's menu.xml, which the test pages bind too.</summary>
 		internal static readonly string MenuXml = Path.Combine(Path.GetDirectoryName(typeof(ExampleTests).Assembly.Location),
-			"../../../../001_GarsaViaWebUISmartLinks/example/menu.xml");
+			"../../../../GarsaVia.Web.UI.SmartLinks/example/menu.xml");
 
 		static string Get(string url)
 		{
