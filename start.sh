@@ -58,9 +58,9 @@ case "${1:-}" in
   stop-web)
     bash serve.sh stop 8082;;
   gprs)
-    built 003_StaffTrackerGPRS/src/bin/StaffTrackerGPRS.dll
+    built StaffTracker.GPRS/src/bin/StaffTrackerGPRS.dll
     bash start.sh data
-    g=003_StaffTrackerGPRS/src
+    g=StaffTracker.GPRS/src
     # SystemPath names the web app's folder, whose Data/ the phone app shares.
     ini_from "$g/Staff Tracker GPRS.ini.template" "$g/Staff Tracker GPRS.ini"
     bash serve.sh start "$g" 8083
