@@ -10,7 +10,7 @@ export MONO_IOMAP=all LD_LIBRARY_PATH="$PWD/stubs/Win32/lib${LD_LIBRARY_PATH:+:$
 ini_from() {
   [ -f "$2" ] && return
   local ini; ini=$(<"$1")
-  printf '%s\n' "${ini//@WEB_DIR@/"$PWD/004_StaffTrackerWEB/src/"}" >"$2"
+  printf '%s\n' "${ini//@WEB_DIR@/"$PWD/StaffTracker.WEB/src/"}" >"$2"
 }
 # Builds everything (bash build.sh) when a program's build output $1 is absent.
 built() {
@@ -18,7 +18,7 @@ built() {
 }
 case "${1:-}" in
   data)
-    d=004_StaffTrackerWEB/src/Data
+    d=StaffTracker.WEB/src/Data
     for db in StaffTrackerSystem StaffTracker; do
       if [ ! -f "$d/$db.mdb" ]; then
         rm -f "$d/$db.new.mdb"
@@ -29,7 +29,7 @@ case "${1:-}" in
     ini_from "$d/Staff Tracker.ini.template" "$d/Staff Tracker.ini"
     ;;
   server)
-    built 004_StaffTrackerWEB/src/bin/StaffTrackerSERVER.exe
+    built StaffTracker.WEB/src/bin/StaffTrackerSERVER.exe
     bash start.sh data
     mkdir -p .run
     if [ -z "${DISPLAY:-}" ]; then
@@ -40,7 +40,7 @@ case "${1:-}" in
       export DISPLAY=":$(cat .run/server.display)"
     fi
     rm -f .run/server.pid
-    ( mono 004_StaffTrackerWEB/src/bin/StaffTrackerSERVER.exe & echo $! >.run/server.pid; wait $! || true
+    ( mono StaffTracker.WEB/src/bin/StaffTrackerSERVER.exe & echo $! >.run/server.pid; wait $! || true
       [ -z "${xvfb:-}" ] || kill $xvfb ) >.run/server.log 2>&1 &
     while [ ! -s .run/server.pid ]; do sleep 0.2; done
     echo "Staff Tracker Server is running on DISPLAY $DISPLAY (process $(cat .run/server.pid)); it stops from its Quit button, or: kill $(cat .run/server.pid)";;
@@ -51,9 +51,9 @@ case "${1:-}" in
   stop-example)
     bash serve.sh stop 8081;;
   web)
-    built 004_StaffTrackerWEB/src/bin/StaffTracker.WEB.dll
+    built StaffTracker.WEB/src/bin/StaffTracker.WEB.dll
     bash start.sh data
-    bash serve.sh start 004_StaffTrackerWEB/src 8082
+    bash serve.sh start StaffTracker.WEB/src 8082
     echo "Staff Tracker.WEB: http://127.0.0.1:8082/wfrmLoadLogin.aspx";;
   stop-web)
     bash serve.sh stop 8082;;

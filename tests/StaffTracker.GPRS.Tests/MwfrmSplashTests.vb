@@ -9,7 +9,7 @@ Imports Xunit
 ''' put back afterwards.
 ''' </summary>
 Public Class MwfrmSplashTests
-    Private Shared ReadOnly DataDir As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../004_StaffTrackerWEB/src/Data"))
+    Private Shared ReadOnly DataDir As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../StaffTracker.WEB/src/Data"))
 
     <Fact>
     Public Sub Welcome_ShowsTheLicensedCustomer()

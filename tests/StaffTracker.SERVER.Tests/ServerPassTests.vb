@@ -12,7 +12,7 @@ Public Class ServerPassTests
     Private ReadOnly mDir As String = Path.Combine(Path.GetTempPath(), "st-server-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly mForm As frmServer
 
-    Friend Shared ReadOnly ShippedData As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../004_StaffTrackerWEB/src/Data/")
+    Friend Shared ReadOnly ShippedData As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../StaffTracker.WEB/src/Data/")
 
     ' Makes the two databases afresh in strDir from the shipped SQL.
     Friend Shared Sub MakeDatabases(ByVal strDir As String)
