@@ -7,7 +7,7 @@ mkdir -p stubs/Win32/lib
 for c in stubs/Win32/*.c; do
   [ -f "$c" ] && gcc -shared -fPIC -O2 -o "stubs/Win32/lib/lib$(basename "$c" .c).so" "$c"
 done
-for p in GarsaVia.Web.UI.SmartLinks/src/*.csproj GarsaVia.Web.UI.SmartLinks.Licensing/src/*.csproj stubs/*/*.vbproj StaffTracker.WEB/src/*.vbproj StaffTracker.GPRS/src/*.vbproj 005_*/src/*.vbproj tests/*/*.csproj tests/*/*.vbproj; do
+for p in GarsaVia.Web.UI.SmartLinks/src/*.csproj GarsaVia.Web.UI.SmartLinks.Licensing/src/*.csproj stubs/*/*.vbproj StaffTracker.WEB/src/*.vbproj StaffTracker.GPRS/src/*.vbproj StaffTrackerSERVER/src/*.vbproj tests/*/*.csproj tests/*/*.vbproj; do
   [ -f "$p" ] || continue
   echo "== build $p"
   dotnet build "$p" -nologo -clp:ErrorsOnly -v q
